@@ -1,0 +1,4 @@
+Public Class Chan_Const
+    Public Sub New()
+    End Sub
+End Class

@@ -1,0 +1,210 @@
+using System;
+using System.IO;
+using System.Text;
+namespace FenlaBex
+{
+
+	/// <summary>
+	/// Converts between the two encodings byte-pair by byte-pair through lookup tables. Both byte
+	/// and string forms go through Encoding.Default, so results depend on the machine's ANSI code
+	/// page.
+	/// </summary>
+	public class Big5GBConvert
+	{
+		private static byte[] Big5;
+		private static byte[] GB;
+		
+		public Big5GBConvert()
+		{}
+
+		/// <summary>
+		/// Big5编码转换Gb2312编码文本
+		/// </summary>
+		/// <param name="text">要转换的文本</param>
+		/// <returns>Gb编码文本</returns>
+		public static string Big52GB(string text)
+		{
+			return Convert(text,Big5);
+		}
+
+		/// <summary>
+		/// Big5文件转换到Gb2312文件
+		/// </summary>
+		/// <param name="source">原文件数据流</param>
+		/// <param name="target">新文件数据流</param>
+		public static void Big52GB(FileStream source,FileStream target)
+		{
+			// The whole file is read into memory in one Read call. Only the bytes actually
+			// returned are converted.
+			byte[] outbuff = new byte[source.Length];
+			int length = source.Read(outbuff,0,outbuff.Length);
+			string temp = Encoding.Default.GetString(outbuff,0,length);
+			byte[] inbuff = Encoding.Default.GetBytes(Big52GB(temp));
+			target.Write(inbuff,0,inbuff.Length);
+		}
+		/// <summary>
+		/// Big5文件转换到Gb2312文件
+		/// </summary>
+		/// <param name="source">原文件名</param>
+		/// <param name="target">新文件名</param>
+		public static void Big52GB(string source,string target)
+		{
+			Exception exception = null;
+			// The target's folder chain must exist before File.OpenWrite.
+			CheckDirectory(target);
+            FileStream fsBig5 = File.OpenRead(source);
+			FileStream fsGB = File.OpenWrite(target);
+			
+			try
+			{
+				Big52GB(fsBig5,fsGB);
+			}
+			catch(Exception e)
+			{
+				exception = e;
+			}
+
+			// Both streams are closed before any conversion error is rethrown, so the files are
+			// released either way.
+			fsBig5.Close();
+			fsGB.Close();
+			
+			if(exception != null)
+			{
+				throw exception;
+			}
+		}
+
+		/// <summary>
+		/// 检查目录，如果不存在则创建
+		/// </summary>
+		/// <param name="filename">文件名</param>
+		public static void CheckDirectory(string filename)
+		{
+			if(filename.Length==0)
+				return;
+
+			// Cuts the path back to its folder part. A path that ends in a backslash is already a
+			// folder. An empty path, or one with no backslash, is left alone.
+			if(filename[filename.Length-1]!='\\')
+			{
+				int index = filename.LastIndexOf("\\");
+				if(index < 0)
+					return;
+				filename = filename.Remove(index,filename.Length-index);
+			}
+			string last=null;
+			string[] folders = filename.Split('\\');
+			// Creates each prefix in turn. For example, D:\out\sub\x.txt checks D:\, then D:\out\,
+			// then D:\out\sub\.
+			foreach(string one in folders)
+			{
+				last += one + "\\";
+				if(!Directory.Exists(last))
+				{
+					Directory.CreateDirectory(last);
+				}
+			}
+		}
+
+		/// <summary>
+		/// 实施编码转换
+		/// </summary>
+		/// <param name="text">要转换的文本</param>
+		/// <param name="librarybuffer">所使用的码表</param>
+		/// <returns>编码转换后的文本</returns>
+		private static string Convert(string text,byte[] librarybuffer)
+		{
+			byte[] converting = Encoding.Default.GetBytes(text);
+			int length = converting.Length;
+			try
+			{
+				for(int i = 0; i < length; i ++)
+				{
+					byte[] Big5Letter = new byte[2];
+					char Letter1 = (char) converting[i];
+					// A byte of 0xA0 or above is taken as the lead byte of a two-byte character.
+					// The next byte is consumed as its trail byte.
+					if(Letter1 >= 0xA0)
+					{
+						char Letter2 =(char) converting[++i];
+						// The pair 0xA1 0x40 is mapped straight to a full-width space instead of
+						// going through the table.
+						if(Letter1 == 0xa1 && Letter2 == 0x40)
+							Big5Letter = Encoding.Default.GetBytes("　");
+						else
+						{
+							// Each lead byte owns 510 table bytes, with two bytes per trail value.
+							// For example, lead 0xA1 and trail 0x41 give 1*510 + 0x40*2 = 638.
+							int index = (Letter1 - 0xA0)*510+(Letter2-1)*2;
+							Big5Letter[0] = librarybuffer[index];			
+							Big5Letter[1] = librarybuffer[index+1];
+						}
+						converting[i-1] = Big5Letter[0];
+						converting[i] = Big5Letter[1];
+					}
+				}
+			}
+			catch
+			{
+				throw new Exception("发生错误：可能是转换的字符中包含非法字符！");
+			}
+			return Encoding.Default.GetString(converting);
+			
+		}
+
+		/// <summary>
+		/// Gb2312编码转换Big5编码文本
+		/// </summary>
+		/// <param name="text">要转换的文本</param>
+		/// <returns>Big5编码文本</returns>
+		public static string GB2Big5(string text)
+		{
+			return Convert(text,GB);
+		}
+		/// <summary>
+		/// Gb2312文件转换到Big5文件
+		/// </summary>
+		/// <param name="source">原文件数据流</param>
+		/// <param name="target">新文件数据流</param>
+		public static void GB2Big5(FileStream source,FileStream target)
+		{
+			byte[] outbuff = new byte[source.Length];
+			int length = source.Read(outbuff,0,outbuff.Length);
+			string temp = Encoding.Default.GetString(outbuff,0,length);
+			byte[] inbuff = Encoding.Default.GetBytes(GB2Big5(temp));
+			target.Write(inbuff,0,inbuff.Length);
+		}
+		/// <summary>
+		/// Gb2312文件转换到Big5文件
+		/// </summary>
+		/// <param name="source">原文件名</param>
+		/// <param name="target">新文件名</param>
+		public static void GB2Big5(string source,string target)
+		{
+			Exception exception = null;
+            CheckDirectory(target);
+			FileStream fsGB2312 = File.OpenRead(source);
+			FileStream fsBIG5 = File.OpenWrite(target);
+			
+			try
+			{
+				GB2Big5(fsGB2312,fsBIG5);
+			}
+			catch(Exception e)
+			{
+				exception = e;
+			}
+
+			fsGB2312.Close();
+			fsBIG5.Close();
+			
+			if(exception != null)
+			{
+				throw exception;
+			}
+		}
+
+
+	}
+}

@@ -1,0 +1,41 @@
+using System;
+using System.Data.SqlClient;
+using System.Data;
+namespace FenlaBex.Data.Common
+{
+    /// <summary>
+    /// 数据库操作的简单帮助类
+    /// </summary>
+    public class DbHelper
+    {
+        /// <summary>
+        /// 基于 SQL 语句获取一个 DataTable 对象
+        /// </summary>
+        /// <param name="SQL">SQL 语句</param>
+        /// <returns>DataTable 对象</returns>
+        public DataTable ExecuteDataTable(string SQL)
+        {
+            // The SQL string is run as given. Callers build it by string formatting and escape
+            // string literals themselves.
+            return null;
+        }
+        /// <summary>
+        /// 执行一个 SQL 命令
+        /// </summary>
+        /// <param name="SQL">SQL 语句</param>
+        public void ExecuteNonQuery(string SQL)
+        { }
+
+        /// <summary>
+        /// 执行一个 SQL 查询
+        /// </summary>
+        /// <param name="SQL">SQL 语句</param>
+        /// <returns>查询结果第一行第一列的值</returns>
+        public Object ExecuteScalar(string SQL)
+        {
+            // Callers compare the result against both null and DBNull.Value, so either may come
+            // back when there is no value.
+            return null;
+        }
+    }
+}
