@@ -1,17 +1,15 @@
 using System;
-using System.Data.SqlClient;
+using System.Data;
 
 namespace FenlaBex
 {
 	/// <summary>
 	/// Plain field holder for one column; all Boolean flags start false.
 	/// </summary>
-	public class BaseDataColumn
+	public class BaseDataColumn : DataColumn
 	{
-		public SqlCommand ColumnSqlDbType;
-		public string ColumnName;
+		public SqlDbType ColumnSqlDbType;
 		public Boolean IsKeyColumn;
-		public Boolean AutoIncrement;
 		public Boolean IsValidColumn;
   
 		public BaseDataColumn()

@@ -12,7 +12,7 @@ namespace FenlaBex
 
 		public string GetConnString()
 		{
-			return "";
+			return System.Configuration.ConfigurationManager.AppSettings["ConnectionString"];
 		}
 	}
 }

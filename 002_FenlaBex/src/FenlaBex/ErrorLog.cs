@@ -14,10 +14,12 @@ namespace FenlaBex
 		/// </summary>
 		public void SaveDataAccessError(SqlException e)
 		{
+			SaveDataAccessError(e.ToString());
 		}
 
 		public void SaveDataAccessError(string message)
 		{
+			new WriteLog().WriteErrLog(message);
 		}
 	}
 }

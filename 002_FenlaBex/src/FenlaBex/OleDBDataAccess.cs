@@ -28,6 +28,12 @@ namespace FenlaBex
 			dbConnection = new OleDbConnection(myDBConfigration.GetConnString());
 		}
 
+		public OleDBDataAccess(string connectionString)
+		{
+			dsAdapter = new OleDbDataAdapter();
+			dbConnection = new OleDbConnection(connectionString);
+		}
+
 	
 		public void Dispose()
 		{

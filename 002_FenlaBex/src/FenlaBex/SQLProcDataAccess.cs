@@ -36,6 +36,12 @@ namespace FenlaBex
 			dbConnection = new SqlConnection(myDBConfigration.GetConnString()) ;
 		}
 
+		public SQLProcDataAccess(string connectionString)
+		{
+			dsAdapter = new SqlDataAdapter();
+			dbConnection = new SqlConnection(connectionString) ;
+		}
+
 		// Do not make this method virtual.
 		// A derived class should not be able to override this method.
 		public void Dispose()

@@ -8,8 +8,12 @@ namespace FenlaBex
 		public WriteLog()
 		{			
 		}
+		/// <summary>
+		/// Appends the error with its time to ErrorLog.txt in the application's folder.
+		/// </summary>
 		public void WriteErrLog(string strLog)
 		{ 
+			System.IO.File.AppendAllText(System.IO.Path.Combine(System.AppDomain.CurrentDomain.BaseDirectory, "ErrorLog.txt"), System.DateTime.Now + " " + strLog + System.Environment.NewLine);
 		}
 	}
 }

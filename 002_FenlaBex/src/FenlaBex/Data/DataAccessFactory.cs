@@ -24,33 +24,40 @@ namespace FenlaBex.Data
 			}
 		}
 
-		public static DataAccess CreateDataAccess(DatabaseProperty pp)
+		public static BaseDataAccess CreateDataAccess(DatabaseProperty pp)
 		{
 			// Only ConnectionString is passed on; UserID and Password are not used here.
 			switch(pp.DatabaseType)
 			{
 				case DatabaseType.MSSQLServer:
-					return new MSSqlDataAccess( pp.ConnectionString);
+					return new SQLProcDataAccess( pp.ConnectionString);
 				case DatabaseType.Oracle:
 					return new OracleDataAccess( pp.ConnectionString);
 				case DatabaseType.OleDBSupported:
-					return new OleDbDataAccess( pp.ConnectionString);
+					return new OleDBDataAccess( pp.ConnectionString);
 				// Any other DatabaseType value falls back to SQL Server.
 				default :
-					return new MSSqlDataAccess( pp.ConnectionString);
+					return new SQLProcDataAccess( pp.ConnectionString);
 			}
 		}
 
 		/// <summary>
 		/// Reads whatever DefaultDatabaseProperty holds at call time, so assign it first.
 		/// </summary>
-		public static DataAccess CreateDataAccess()
+		public static BaseDataAccess CreateDataAccess()
 		{
 			return CreateDataAccess(defaultDatabaseProperty);
 		}
 	}
 
 	#endregion
+
+    public enum DatabaseType
+    {
+        MSSQLServer,
+        Oracle,
+        OleDBSupported
+    }
 
     #region DatabaseProperty
     public struct DatabaseProperty

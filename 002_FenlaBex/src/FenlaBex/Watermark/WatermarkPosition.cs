@@ -813,7 +813,7 @@ namespace FenlaBex.Watermark
             float watermarkHeight = watermarkSize.Height;
 
             float lastX = 0;
-            float lastY = 0;
+            float lastY = _currentY;
 
             // A tile that would reach the right edge sends the cursor back to the left margin of
             // the next row. Example: with a 300-wide image, offset 10, a 100-wide watermark and
@@ -830,8 +830,9 @@ namespace FenlaBex.Watermark
             if (lastY >= imageHeight)
                 return false;
 
-            _currentX = lastX;
-            _currentY = lastY;
+            // GetRectangle adds the offsets again, so the cursor stays one offset short.
+            _currentX = lastX - _offsetX;
+            _currentY = lastY - _offsetY;
 
             _moveFlag = true;
 

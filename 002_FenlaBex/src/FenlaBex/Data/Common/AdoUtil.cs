@@ -283,7 +283,7 @@ namespace FenlaBex.Data.Common
             // The assembly is loaded by display name, so it must be resolvable by the runtime from
             // the probing path at call time.
             string strAssembly = "FenlaBex";
-            string strClass = strAssembly + ".DbUtil";
+            string strClass = strAssembly + ".Data.Oracle.DbUtil";
             Assembly asmb = Assembly.Load(strAssembly);
             // CreateInstance needs a public parameterless constructor and returns null when the
             // type name is not found in the assembly.

@@ -17,14 +17,16 @@ namespace FenlaBex.Data.Common
         {
             // The SQL string is run as given. Callers build it by string formatting and escape
             // string literals themselves.
-            return null;
+            return DataAccessFactory.CreateDataAccess().GetDataView(SQL).Table;
         }
         /// <summary>
         /// 执行一个 SQL 命令
         /// </summary>
         /// <param name="SQL">SQL 语句</param>
         public void ExecuteNonQuery(string SQL)
-        { }
+        {
+            DataAccessFactory.CreateDataAccess().ExecuteSqlNoneReturn(SQL);
+        }
 
         /// <summary>
         /// 执行一个 SQL 查询
@@ -35,7 +37,7 @@ namespace FenlaBex.Data.Common
         {
             // Callers compare the result against both null and DBNull.Value, so either may come
             // back when there is no value.
-            return null;
+            return DataAccessFactory.CreateDataAccess().GetOneValue(SQL);
         }
     }
 }
