@@ -3,9 +3,9 @@ Imports System.Text.RegularExpressions
 
 Public Class NukeString
 
-    Private Shared pystr() As String
+    Private Shared pystr() As String = {"a", "b", "c", "d", "e", "f", "g", "h", "j", "k", "l", "m", "n", "o", "p", "q", "r", "s", "t", "w", "x", "y", "z"}
 
-    Private Shared pyvalue() As Integer
+    Private Shared pyvalue() As Integer = {-20319, -20283, -19775, -19218, -18710, -18526, -18239, -17922, -17417, -16474, -16212, -15640, -15165, -14922, -14914, -14630, -14149, -14090, -13318, -12838, -12556, -11847, -11055}
 
     Private str As String
 
@@ -75,7 +75,7 @@ Public Class NukeString
 
                 While j2 >= 0
 
-                    If pyvalue(j2) < k Then
+                    If pyvalue(j2) <= k Then
 
                         result += pystr(j2)
 

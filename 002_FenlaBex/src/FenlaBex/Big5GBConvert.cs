@@ -17,6 +17,32 @@ namespace FenlaBex
 		public Big5GBConvert()
 		{}
 
+		static Big5GBConvert()
+		{
+			Big5 = MakeTable(Encoding.GetEncoding(950), Encoding.GetEncoding(936));
+			GB = MakeTable(Encoding.GetEncoding(936), Encoding.GetEncoding(950));
+		}
+
+		/// <summary>
+		/// 码表：每个双字节对在 (lead - 0xA0) * 510 + (trail - 1) * 2 处存放它在另一编码中的双字节对，
+		/// 另一编码没有的字存为 "??"。
+		/// </summary>
+		private static byte[] MakeTable(Encoding from, Encoding to)
+		{
+			byte[] table = new byte[96 * 510];
+			for(int lead = 0xA0; lead <= 0xFF; lead++)
+			{
+				for(int trail = 1; trail <= 0xFF; trail++)
+				{
+					byte[] pair = to.GetBytes(from.GetString(new byte[] { (byte)lead, (byte)trail }));
+					int index = (lead - 0xA0) * 510 + (trail - 1) * 2;
+					table[index] = pair.Length == 2 ? pair[0] : (byte)'?';
+					table[index + 1] = pair.Length == 2 ? pair[1] : (byte)'?';
+				}
+			}
+			return table;
+		}
+
 		/// <summary>
 		/// Big5编码转换Gb2312编码文本
 		/// </summary>

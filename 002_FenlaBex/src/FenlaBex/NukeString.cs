@@ -53,9 +53,9 @@ namespace FenlaBex
 		#region 汉字简拼集
 		//以下是作为集合存放数据的
 		//这是常用汉字简拼集
-		private static string[] pystr;
+		private static string[] pystr = {"a", "b", "c", "d", "e", "f", "g", "h", "j", "k", "l", "m", "n", "o", "p", "q", "r", "s", "t", "w", "x", "y", "z"};
 		//这是汉字字符对应GB码的集合
-		private static int[] pyvalue;
+		private static int[] pyvalue = {-20319, -20283, -19775, -19218, -18710, -18526, -18239, -17922, -17417, -16474, -16212, -15640, -15165, -14922, -14914, -14630, -14149, -14090, -13318, -12838, -12556, -11847, -11055};
 		#endregion
 
 		/// <summary>
@@ -86,10 +86,10 @@ namespace FenlaBex
 				else 
 				{ 
 					// pyvalue must be ascending and parallel to pystr. The search from the end
-					// takes the last entry below Value.
+					// takes the last entry at or below Value, where that initial begins.
 					for (int j = pyvalue.Length - 1; j >= 0; j--) 
 					{ 
-						if (pyvalue[j] < Value) 
+						if (pyvalue[j] <= Value) 
 						{ 
 							Chars = Chars + pystr[j]; break; 
 						} 
