@@ -37,7 +37,7 @@ Public Class Cart
                 arraycount = arraycount + 1
             End If
         Next
-        Return dd
+        Return total
     End Function
 
     Public Function CCcart_LineTotal(ByVal CCcart,ByVal i) '得到每一种商品的总金额和数量
@@ -67,7 +67,7 @@ Public Class Cart
 
             Next
         strtemp = Left(strtemp, Len(strtemp) - 1)
-        HttpContext.Current.Response.Cookies(cookiename) = strtemp
+        HttpContext.Current.Response.Cookies(cookiename).Value = strtemp
 	        Catch
 		End Try 
     End Function
@@ -77,7 +77,7 @@ Public Class Cart
         Dim intI, intJ As Integer
         Dim strTemp As String
         Dim arrTemp(), arrLineItem() As String
-        strTemp = HttpContext.Current.Request.Cookies(cookiename) '得到所有的商品并放入字符串中格式是商品1|商品2|商品3、、、
+        strTemp = HttpContext.Current.Request.Cookies(cookiename).Value '得到所有的商品并放入字符串中格式是商品1|商品2|商品3、、、
         arrTemp = Split(strTemp, "|") '用|把字符串分离为数组
         For intI = 0 To UBound(arrTemp)
             arrLineItem = Split(arrTemp(intI), "^") '将每个商品的各项加入到数组中
@@ -154,7 +154,7 @@ Public Class Cart
 
         ' Make the ID column the primary key column.
         Dim PrimaryKeyColumns(0) As DataColumn
-        PrimaryKeyColumns(0) = table.Columns("id")
+        PrimaryKeyColumns(0) = table.Columns("N_ID")
         table.PrimaryKey = PrimaryKeyColumns
 
         ' Instantiate a DataSet.将表增加到记录集中
@@ -163,26 +163,18 @@ Public Class Cart
         dataset.Tables.Add(table)
 
 
-        Dim strApp As String
-        
-        strApp =  HttpContext.Current.Application("online")
-        Dim kk() As String
-        Dim kkkk() As String
+        Dim arr = CookieToCart("CharonCart")
         Dim i As Integer 'Here is where we'll keep track of which row number we're
         ' Add DataRow object to the table.
-        kk = Split(strApp, ",") '将所有的用户,分开后放到一个数组KK中 
-        While UBound(kk) > i
-            kkkk = Split(kk(i), "|")
-            If kkkk(0).ToString <> "客人" Then
+        While UBound(arr, 2) >= i
+            If arr(CC_ProductID, i) <> "" Then
                 Dim row As DataRow
                 row = table.NewRow() '构建新的行
-                row("id") = i
-                row("C_ZXYH") = kkkk(0).ToString
-                row("DT_ZXYH") = kkkk(1).ToString
-                row("C_BSMM") = kkkk(2).ToString
-                row("C_MMIP") = kkkk(3).ToString
-                row("C_ZSXM") = kkkk(4).ToString
-                row("N_YHID") = kkkk(5).ToString
+                row("N_ID") = i
+                row("N_ProductID") = arr(CC_ProductID, i)
+                row("C_ProductName") = arr(CC_Name, i)
+                row("N_Price") = arr(CC_Price, i)
+                row("N_Quantity") = arr(CC_Quantity, i)
                 table.Rows.Add(row)
             End If
 

@@ -180,7 +180,7 @@ Public Class StringFormat
             CH_CZ = StrConv(str, VbStrConv.TraditionalChinese, 0)
             Return CH_CZ
         ElseIf T = CNTW.TW_CN Then
-            CH_CZ = StrConv(str, VbStrConv.TraditionalChinese, 0)  '简体转换繁体
+            CH_CZ = StrConv(str, VbStrConv.SimplifiedChinese, 0)  '繁体转换简体
             Return CH_CZ
         End If
     End Function
@@ -206,7 +206,7 @@ Public Class StringFormat
         Dim sCode As String
         Dim j As Integer
         Dim sTemp As String
-        If para <> "" Then
+        If para = "" Then
             isChinese = False
             Exit Function
         End If
