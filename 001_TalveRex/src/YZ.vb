@@ -62,7 +62,7 @@ Public Class YZ
 
     ''验证身份证号.生日 性别
     Public Function idcard_check(ByVal id As String, ByVal birthday As String, ByVal sex As Integer) As Boolean
-        Dim d, c As Integer
+        Dim d As String, c As Integer
         Dim datestring, datestring2 As String
         If Len(id) <> 15 And Len(id) <> 18 Then
             Return False

@@ -1,0 +1,18 @@
+Imports TalveRex
+
+Public Class SecurityTests
+    <Fact>
+    Public Sub HashesAndDesPairs()
+        Dim s As New Security()
+        Assert.Equal("CE-14-73-CF-80-C6-B3-FD-A8-E3-DF-C0-06-AD-C3-15", Security.EncryptMD5("abc"))
+        Assert.Equal("900150983cd24fb0d6963f7d28e17f72", s.EncryptDVbbsMD5("abc", 32))
+        Assert.Equal("3cd24fb0d6963f7d", s.EncryptDVbbsMD5("abc", 16))
+        Dim hex = s.Encrypt("中文abc", "12345678")
+        Assert.Matches("^[0-9A-F]+$", hex)
+        Assert.Equal("中文abc", s.Decrypt(hex, "12345678"))
+        Assert.Equal("中文abc", s.DecryptString(s.EncryptString("中文abc", "12345678"), "12345678"))
+        Assert.Equal("pw", s.DecryptPassWord(s.EncryptPassWord("pw")))
+        Assert.True(s.ValidateString(s.Encrypt("abc", "87654321"), "abc", 2))
+        Assert.False(s.ValidateString(s.Encrypt("abc", "87654321"), "abd", 2))
+    End Sub
+End Class
