@@ -38,6 +38,7 @@ Public Class Site
     Public Function Run(ByVal method As String, Optional ByVal query As String = "") As String
         Dim request = CType(WebRequest.Create("http://127.0.0.1:" & Port & "/" & method & ".run" & query), HttpWebRequest)
         request.CookieContainer = Cookies
+        request.AllowAutoRedirect = False
         Dim response As WebResponse
         Try
             response = request.GetResponse()
@@ -45,7 +46,7 @@ Public Class Site
             response = e.Response
         End Try
         Using reader As New StreamReader(response.GetResponseStream(), Text.Encoding.UTF8)
-            Return reader.ReadToEnd()
+            Return response.Headers("Location") & reader.ReadToEnd()
         End Using
     End Function
 

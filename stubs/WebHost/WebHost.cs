@@ -7,6 +7,7 @@ using System;
 using System.Collections;
 using System.IO;
 using System.Net;
+using System.Text.RegularExpressions;
 using System.Threading;
 using System.Web;
 using System.Web.Hosting;
@@ -88,7 +89,8 @@ public class WebHost : MarshalByRefObject
 		{
 			if(string.Compare(name, "Content-Length", true) == 0 || string.Compare(name, "Transfer-Encoding", true) == 0)
 				return;
-			context.Response.Headers.Add(name, value);
+			// HTTP headers carry ASCII: other characters (a Chinese redirect address) go percent-encoded in UTF-8.
+			context.Response.Headers.Add(name, Regex.Replace(value, "[^\\x00-\\x7F]+", delegate(Match m) { return Uri.EscapeDataString(m.Value); }));
 		}
 
 		public override void SendResponseFromMemory(byte[] data, int length)
