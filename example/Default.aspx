@@ -2,7 +2,7 @@
 <%@ Import Namespace="FenlaBex" %>
 <html><body>
 <h1>Back end example</h1>
-<p>TalveRex MoneyFormat.CChinese(1234.5): <%= new TalveRex.MoneyFormat().CChinese("1234.5") %></p>
+<p>TalveRex MoneyFormat.CChinese("1234"): <%= new TalveRex.MoneyFormat().CChinese("1234") %></p>
 <p>TalveRex NukeString.Number2ChineseUpper(2024): <%= TalveRex.NukeString.Number2ChineseUpper(2024) %></p>
 <p>FenlaBex NukeString.GB2Spell("中文"): <%= FenlaBex.NukeString.GB2Spell("中文") %></p>
 <p>FenlaBex Big5GBConvert.GB2Big5("中国"): <%= Big5GBConvert.GB2Big5("中国") %></p>
