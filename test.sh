@@ -3,4 +3,4 @@
 set -euo pipefail
 cd "$(dirname "$0")"
 export LC_ALL=zh_CN.GBK MONO_IOMAP=all DOTNET_CLI_UI_LANGUAGE=en
-dotnet test Backend.slnx
+dotnet test Backend.slnx -m:1
