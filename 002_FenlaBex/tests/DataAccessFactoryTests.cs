@@ -1,5 +1,7 @@
+using System.Data;
 using FenlaBex;
 using FenlaBex.Data;
+using FenlaBex.Data.Common;
 using Xunit;
 
 public class DataAccessFactoryTests
@@ -13,5 +15,27 @@ public class DataAccessFactoryTests
         Assert.IsType<SQLProcDataAccess>(DataAccessFactory.CreateDataAccess(pp));
         pp.DatabaseType = (DatabaseType)42;
         Assert.IsType<SQLProcDataAccess>(DataAccessFactory.CreateDataAccess(pp));
+    }
+
+    [Fact]
+    public void DbHelperRunsItsSqlOnTheDefaultDatabase()
+    {
+        DatabaseProperty pp = new DatabaseProperty();
+        pp.ConnectionString = Database.ConnectionString;
+        pp.DatabaseType = DatabaseType.MSSQLServer;
+        DataAccessFactory.DefaultDatabaseProperty = pp;
+        DbHelper helper = new DbHelper();
+        helper.ExecuteNonQuery("CREATE TABLE City (name nvarchar(20))");
+        helper.ExecuteNonQuery("INSERT INTO City VALUES (N'北京')");
+        helper.ExecuteNonQuery("INSERT INTO City VALUES (N'上海')");
+        Assert.Equal("2", helper.ExecuteScalar("SELECT COUNT(*) FROM City"));
+        DataTable table = helper.ExecuteDataTable("SELECT name FROM City ORDER BY name DESC");
+        Assert.Equal("北京", table.Rows[0][0]);
+    }
+
+    [Fact]
+    public void AdoUtilCreatesTheOracleDbUtil()
+    {
+        Assert.IsType<FenlaBex.Data.Oracle.DbUtil>(AdoUtil.Create());
     }
 }

@@ -80,11 +80,13 @@ namespace DBHelper {
 			// compile
 			CompilerParameters cparams = new CompilerParameters();
 			cparams.OutputAssembly = asmname;
-			// The generated code uses SqlClient and DataTable, hence the System.Data reference.
+			// The generated code uses SqlClient and DataTable, hence the System.Data reference, and
+			// System.Xml, where DataTable's interfaces are defined.
 			// "/t:library" makes the output a DLL with no entry point.
 			cparams.WarningLevel = 4;
 			cparams.ReferencedAssemblies.Add("System.dll");
 			cparams.ReferencedAssemblies.Add("System.Data.dll");
+			cparams.ReferencedAssemblies.Add("System.Xml.dll");
 			cparams.CompilerOptions = "/t:library";			
 			CodeCompileUnit unit = new CodeCompileUnit();
 			unit.Namespaces.Add(Generate(ns, classname));

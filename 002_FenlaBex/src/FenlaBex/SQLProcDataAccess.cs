@@ -360,6 +360,7 @@ namespace FenlaBex
 						dsAdapter.InsertCommand.Transaction = dsTransaction;
 						dsAdapter.RowUpdated += new SqlRowUpdatedEventHandler ( OnRowUpdated );
 						dsAdapter.Update(myDataSet,myParentTable.TableName); //Relations对象父表
+						dsAdapter.RowUpdated -= new SqlRowUpdatedEventHandler ( OnRowUpdated );
 
 						DataTable myChildTable;
 						myChildTable    =   myDataSet.Relations[0].ChildTable;
