@@ -947,7 +947,7 @@ namespace FenlaBex
             // The link stores its target as a script path string, "Form1." plus the TextBox
             // UniqueID. OverInput later evals that string to reach the field, so the TextBox must
             // sit in a form named Form1.
-            Literal.Text = "<a onclick=\"curEditName='Form1." + TextBox.UniqueID + "';showkeyboard('Form1." + TextBox.UniqueID + "')\" style={cursor:hand;}><font color=\"#0000CC\">使用软键盘</font></a>\n";
+            Literal.Text = "<a onclick=\"curEditName='Form1." + TextBox.UniqueID + "';showkeyboard('Form1." + TextBox.UniqueID + "')\" style={cursor:hand;}><font color=\"" + strcolor + "\">使用软键盘</font></a>\n";
 
         }
         #endregion
