@@ -1,6 +1,22 @@
+Imports System.Web
 Imports TalveRex
 
 Public Class SecurityTests
+    Public Shared Function QueryString() As String
+        Dim s As New Security()
+        If HttpContext.Current.Request("q") Is Nothing Then Return s.EncryptQueryString("id=5&name=中文")
+        Return s.DecryptQueryString(HttpContext.Current.Request("q"))
+    End Function
+
+    <Fact>
+    Public Sub QueryStringPairCrossesAnAddress()
+        Using site As New Site()
+            Dim encrypted = site.Run("SecurityTests.QueryString")
+            Assert.Matches("^[0-9A-Za-z%]+$", encrypted)
+            Assert.Equal("id=5&name=中文", site.Run("SecurityTests.QueryString", "?q=" & encrypted))
+        End Using
+    End Sub
+
     <Fact>
     Public Sub HashesAndDesPairs()
         Dim s As New Security()
@@ -14,5 +30,10 @@ Public Class SecurityTests
         Assert.Equal("pw", s.DecryptPassWord(s.EncryptPassWord("pw")))
         Assert.True(s.ValidateString(s.Encrypt("abc", "87654321"), "abc", 2))
         Assert.False(s.ValidateString(s.Encrypt("abc", "87654321"), "abd", 2))
+    End Sub
+
+    <Fact>
+    Public Sub GetResourceReadsAnEmbeddedTextOfTheCaller()
+        Assert.Equal("你好，资源", New ResourceFormat().GetResource("TalveRex.Tests", "Greeting.txt"))
     End Sub
 End Class

@@ -7,7 +7,7 @@ Imports System.Web
 ''' <summary>
 ''' The tests' site (tests/site) served by stubs/WebHost on a free loopback port, with this assembly in
 ''' its bin folder. A request to /Class.Method.run runs that shared test method in a real request and
-''' answers what it returns; the cookies of one Site go with each of its requests.
+''' answers what it returns (.page: on a TestPage); the cookies of one Site go with each of its requests.
 ''' </summary>
 Public Class Site
     Implements IDisposable
@@ -36,9 +36,33 @@ Public Class Site
     End Sub
 
     Public Function Run(ByVal method As String, Optional ByVal query As String = "") As String
-        Dim request = CType(WebRequest.Create("http://127.0.0.1:" & Port & "/" & method & ".run" & query), HttpWebRequest)
-        request.CookieContainer = Cookies
-        request.AllowAutoRedirect = False
+        Return Send(Request(method, query))
+    End Function
+
+    ''' <summary>Gets a page, then posts a file back to it in its field "file", as a browser sends an upload.</summary>
+    Public Function Upload(ByVal method As String, ByVal fileName As String, ByVal contentType As String, ByVal data As Byte(), Optional ByVal query As String = "") As String
+        Dim state = Text.RegularExpressions.Regex.Match(Run(method, query), "id=""__VIEWSTATE"" value=""([^""]*)""").Groups(1).Value
+        Dim post = Request(method, query)
+        Dim head = Text.Encoding.UTF8.GetBytes("--b" & vbCrLf & "Content-Disposition: form-data; name=""__VIEWSTATE""" & vbCrLf & vbCrLf & state & vbCrLf & "--b" & vbCrLf & "Content-Disposition: form-data; name=""file""; filename=""" & fileName & """" & vbCrLf & "Content-Type: " & contentType & vbCrLf & vbCrLf)
+        Dim tail = Text.Encoding.UTF8.GetBytes(vbCrLf & "--b--" & vbCrLf)
+        post.Method = "POST"
+        post.ContentType = "multipart/form-data; boundary=b"
+        Using body = post.GetRequestStream()
+            body.Write(head, 0, head.Length)
+            body.Write(data, 0, data.Length)
+            body.Write(tail, 0, tail.Length)
+        End Using
+        Return Send(post)
+    End Function
+
+    Private Function Request(ByVal method As String, ByVal query As String) As HttpWebRequest
+        Dim result = CType(WebRequest.Create("http://127.0.0.1:" & Port & "/" & method & If(method.EndsWith(".page"), "", ".run") & query), HttpWebRequest)
+        result.CookieContainer = Cookies
+        result.AllowAutoRedirect = False
+        Return result
+    End Function
+
+    Private Function Send(ByVal request As HttpWebRequest) As String
         Dim response As WebResponse
         Try
             response = request.GetResponse()
@@ -72,5 +96,35 @@ Public Class SiteHandler
         Dim dot = name.LastIndexOf(".")
         Dim method = Type.GetType("TalveRex.Tests." & name.Substring(0, dot)).GetMethod(name.Substring(dot + 1))
         context.Response.Write(method.Invoke(Nothing, Nothing))
+    End Sub
+End Class
+
+''' <summary>
+''' A page of the tests' site, with a form and a file input: /Class.Method.page runs that shared test method with this page in its
+''' Load and answers what it returns, or the rendered page when it returns Nothing.
+''' </summary>
+Public Class TestPage
+    Inherits UI.Page
+
+    Public ReadOnly Form As New UI.HtmlControls.HtmlForm()
+    Public ReadOnly File As New UI.HtmlControls.HtmlInputFile()
+
+    Protected Overrides Sub OnInit(ByVal e As EventArgs)
+        Form.ID = "Form1"
+        Controls.Add(Form)
+        File.ID = "file"
+        Form.Controls.Add(File)
+        MyBase.OnInit(e)
+    End Sub
+
+    Protected Overrides Sub OnLoad(ByVal e As EventArgs)
+        MyBase.OnLoad(e)
+        Dim name = Path.GetFileNameWithoutExtension(Request.Path)
+        Dim dot = name.LastIndexOf(".")
+        Dim result = Type.GetType("TalveRex.Tests." & name.Substring(0, dot)).GetMethod(name.Substring(dot + 1)).Invoke(Nothing, New Object() {Me})
+        If result IsNot Nothing Then
+            Response.Write(result)
+            Response.End()
+        End If
     End Sub
 End Class

@@ -25,6 +25,24 @@ Public Class UserTests
         Return "passed"
     End Function
 
+    Public Shared Function GuardOld() As String
+        Call New UserLook().UserQX_old()
+        Return "passed"
+    End Function
+
+    Public Shared Function Injection() As String
+        Call New UserLook().SQLinster()
+        Return "passed"
+    End Function
+
+    Public Shared Function Rights() As String
+        HttpContext.Current.Request.Cookies.Set(New HttpCookie("userInfo", "RYQX=news,mail&LTQX=3,5"))
+        Dim look As New UserLook()
+        If HttpContext.Current.Request("page") = "Y" Then look.UserLookPageY(HttpContext.Current.Request("qx"))
+        If HttpContext.Current.Request("page") = "N" Then look.UserLookPageN(HttpContext.Current.Request("qx"))
+        Return look.UserLookButton("news,mail,bbs") & "," & look.UserLookButton("news") & "," & look.UserLookButton_LTQX("1,3,5") & "," & look.UserLookButton_LTQX("3")
+    End Function
+
     <Fact>
     Public Sub OnlineListInApplicationState()
         Using site As New Site()
@@ -44,6 +62,41 @@ Public Class UserTests
             site.Cookies.Add(New Cookie("code", "c9", "/", "127.0.0.1"))
             site.Run("UserTests.Members")
             Assert.Contains("LoginOut.aspx", site.Run("UserTests.Guard"))
+            Assert.StartsWith("/LoginOut.aspx", site.Run("UserTests.GuardOld"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub GuardLetsAnOnlineUserThroughAndRenewsTheCookie()
+        Using site As New Site()
+            site.Cookies.Add(New Cookie("code", "c1", "/", "127.0.0.1"))
+            site.Cookies.Add(New Cookie("userInfo", "RYID=7&RYDM=zhang&RYQX=news", "/", "127.0.0.1"))
+            site.Run("UserTests.Members")
+            Assert.Equal("passed", site.Run("UserTests.Guard"))
+            Assert.Contains("RYID=7&RYDM=zhang&RYMC=&BMID=&LTQX=&RYQX=news", site.Cookies.GetCookieHeader(New Uri("http://127.0.0.1/")))
+            Assert.Equal("passed", site.Run("UserTests.GuardOld"))
+            Assert.Matches("BCDLSJ=\d{4}", site.Cookies.GetCookieHeader(New Uri("http://127.0.0.1/")))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub InjectedQueriesAreTurnedAway()
+        Using site As New Site()
+            Assert.Equal("passed", site.Run("UserTests.Injection", "?id=5&name=abc"))
+            Dim refused = site.Run("UserTests.Injection", "?id=5&name=1%20and%201=1")
+            Assert.Contains("参数 name的值中包含非法字符串", refused)
+            Assert.Contains("location.href='LoginOut.aspx '", refused)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub PageAndButtonRightsFollowTheCookie()
+        Using site As New Site()
+            Assert.Equal("True,False,True,False", site.Run("UserTests.Rights"))
+            Assert.Equal("True,False,True,False", site.Run("UserTests.Rights", "?page=Y&qx=bbs,mail"))
+            Assert.StartsWith("/LoginQXno.aspx", site.Run("UserTests.Rights", "?page=Y&qx=bbs"))
+            Assert.Equal("True,False,True,False", site.Run("UserTests.Rights", "?page=N&qx=news"))
+            Assert.StartsWith("/LoginQXno.aspx", site.Run("UserTests.Rights", "?page=N&qx=news,mail"))
         End Using
     End Sub
 End Class
