@@ -18,6 +18,7 @@ Public Class UserLogin
             Loop
             HttpContext.Current.Response.Cookies("code").Value = strCode
             HttpContext.Current.Response.Cookies("code").Expires = "December 31,2008"
+            HttpContext.Current.Request.Cookies.Set(HttpContext.Current.Response.Cookies("code"))
             '输出Cookie，随机码(12位)，纪录客人登陆IP
         End If
         Dim ltmpDates As Date = DateTime.Now

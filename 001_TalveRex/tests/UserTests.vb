@@ -46,9 +46,8 @@ Public Class UserTests
     <Fact>
     Public Sub OnlineListInApplicationState()
         Using site As New Site()
-            site.Cookies.Add(New Cookie("code", "123456789012", "/", "127.0.0.1"))
             Dim visit = site.Run("UserTests.Visit").Split("#"c)
-            Assert.Matches("^客人\|[^|]+\|123456789012\|127\.0\.0\.1\|客户\|客户编号,$", visit(0))
+            Assert.Matches("^客人\|[^|]+\|[0-9]{12}\|127\.0\.0\.1\|客户\|客户编号,$", visit(0))
             Assert.Equal("0", visit(1))
             Assert.Equal("1#张三(10.0.0.1),客户(10.0.0.2),#1", site.Run("UserTests.Members"))
             site.Cookies.Add(New Cookie("code", "c1", "/", "127.0.0.1"))
