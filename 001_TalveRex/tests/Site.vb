@@ -92,11 +92,15 @@ Public Class SiteHandler
     End Property
 
     Public Sub ProcessRequest(ByVal context As HttpContext) Implements IHttpHandler.ProcessRequest
-        Dim name = Path.GetFileNameWithoutExtension(context.Request.Path)
-        Dim dot = name.LastIndexOf(".")
-        Dim method = Type.GetType("TalveRex.Tests." & name.Substring(0, dot)).GetMethod(name.Substring(dot + 1))
-        context.Response.Write(method.Invoke(Nothing, Nothing))
+        context.Response.Write(Invoke(context.Request.Path))
     End Sub
+
+    ''' <summary>Calls the shared test method that a path /Class.Method.ext names.</summary>
+    Public Shared Function Invoke(ByVal requestPath As String, ByVal ParamArray arguments As Object()) As Object
+        Dim name = Path.GetFileNameWithoutExtension(requestPath)
+        Dim dot = name.LastIndexOf(".")
+        Return Type.GetType("TalveRex.Tests." & name.Substring(0, dot)).GetMethod(name.Substring(dot + 1)).Invoke(Nothing, arguments)
+    End Function
 End Class
 
 ''' <summary>
@@ -119,9 +123,7 @@ Public Class TestPage
 
     Protected Overrides Sub OnLoad(ByVal e As EventArgs)
         MyBase.OnLoad(e)
-        Dim name = Path.GetFileNameWithoutExtension(Request.Path)
-        Dim dot = name.LastIndexOf(".")
-        Dim result = Type.GetType("TalveRex.Tests." & name.Substring(0, dot)).GetMethod(name.Substring(dot + 1)).Invoke(Nothing, New Object() {Me})
+        Dim result = SiteHandler.Invoke(Request.Path, Me)
         If result IsNot Nothing Then
             Response.Write(result)
             Response.End()

@@ -282,8 +282,8 @@ namespace SqlServerStandIn
 				}
 				else
 				{
-					Match definition = Procedure(proc);
-					string[] declared = Split(definition.Groups[1].Value + definition.Groups[2].Value, ',');
+					string body;
+					string[] declared = Procedure(proc, out body);
 					for (int i = 0; i < declared.Length; i++)
 					{
 						Match p = Parameter(declared[i]);
@@ -304,7 +304,7 @@ namespace SqlServerStandIn
 						}
 						scope[p.Groups[1].Value] = v;
 					}
-					status = Execute(definition.Groups[3].Value, scope, DoneInProc);
+					status = Execute(body, scope, DoneInProc);
 				}
 				w.Write((byte)0x79);
 				w.Write(status);
@@ -452,8 +452,8 @@ namespace SqlServerStandIn
 		{
 			List<object[]> rows = new List<object[]>();
 			rows.Add(new object[] { "@RETURN_VALUE", 4, (int)SqlDbType.Int, null, 10, 0 });
-			Match definition = Procedure(proc);
-			foreach (string declaration in Split(definition.Groups[1].Value + definition.Groups[2].Value, ','))
+			string body;
+			foreach (string declaration in Procedure(proc, out body))
 			{
 				Match p = Parameter(declaration);
 				Match type = Regex.Match(p.Groups[2].Value, @"^(\w+)\s*(?:\(\s*(\w+)\s*(?:,\s*(\d+))?\s*\))?", Options);
@@ -470,14 +470,17 @@ namespace SqlServerStandIn
 			DoneToken(DoneInProc, 0x11, 0xC1, rows.Count);
 		}
 
-		Match Procedure(string proc)
+		/// <summary>A stored procedure's parameter declarations, and its body.</summary>
+		string[] Procedure(string proc, out string body)
 		{
 			object definition = Query("SELECT ROUTINE_DEFINITION FROM INFORMATION_SCHEMA.ROUTINES WHERE ROUTINE_NAME = @name", null, null, false, "@name", proc);
 			if (definition == null)
 			{
 				throw new Exception("Could not find stored procedure '" + proc + "'.");
 			}
-			return Regex.Match((string)definition, @"^\s*CREATE\s+PROC(?:EDURE)?\s+[\w\[\]\.]+\s*(?:\((.*?)\)|(.*?))\s*\bAS\s+(.*)$", Options);
+			Match m = Regex.Match((string)definition, @"^\s*CREATE\s+PROC(?:EDURE)?\s+[\w\[\]\.]+\s*(?:\((.*?)\)|(.*?))\s*\bAS\s+(.*)$", Options);
+			body = m.Groups[3].Value;
+			return Split(m.Groups[1].Value + m.Groups[2].Value, ',');
 		}
 
 		static Match Parameter(string declaration)
