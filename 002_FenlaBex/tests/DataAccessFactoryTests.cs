@@ -1,3 +1,4 @@
+using System;
 using System.Data;
 using FenlaBex;
 using FenlaBex.Data;
@@ -28,7 +29,9 @@ public class DataAccessFactoryTests
         helper.ExecuteNonQuery("CREATE TABLE City (name nvarchar(20))");
         helper.ExecuteNonQuery("INSERT INTO City VALUES (N'北京')");
         helper.ExecuteNonQuery("INSERT INTO City VALUES (N'上海')");
-        Assert.Equal("2", helper.ExecuteScalar("SELECT COUNT(*) FROM City"));
+        Assert.Equal(2, Convert.ToInt32(helper.ExecuteScalar("SELECT COUNT(*) FROM City")));
+        Assert.Equal("上海", helper.ExecuteScalar("SELECT name FROM City WHERE name = N'上海'"));
+        Assert.Null(helper.ExecuteScalar("SELECT name FROM City WHERE name = N'广州'"));
         DataTable table = helper.ExecuteDataTable("SELECT name FROM City ORDER BY name DESC");
         Assert.Equal("北京", table.Rows[0][0]);
     }

@@ -34,5 +34,14 @@ public class SPTests
             .Invoke(null, new object[] { connection, table, 2005 });
         Assert.Equal(1, rows);
         Assert.Equal("Aftershock", table.Rows[0]["title"]);
+        object[] arguments = { connection, null, 2002, "?" };
+        Assembly.LoadFrom(dll).GetType("Films.Procedures").GetMethod("FilmTitle").Invoke(null, arguments);
+        Assert.Equal("Hero", arguments[3]);
+
+        sp.CreateFile(new[] { "FilmTitle" }, "Films", "Procedures", file);
+        code = File.ReadAllText(file);
+        Assert.Contains("int year_param, ref string title_param)", code);
+        Assert.DoesNotContain("FilmsAfter", code);
+        Assert.True(sp.Names.Contains("FilmTitle"));
     }
 }

@@ -72,6 +72,9 @@ namespace DBHelper {
 		public CompilerResults Compile(string[] storedprocs, string ns, string classname, string asmname)
 		{
 			allsp.Clear();
+			foreach (string name in storedprocs)
+				allsp.Add(name);
+			GetParameters();
 			return Compile(ns, classname, asmname);
 		}
 
@@ -96,6 +99,9 @@ namespace DBHelper {
 		public void CreateFile(string[] storedprocs, string ns, string classname, string filename)
 		{
 			allsp.Clear();
+			foreach (string name in storedprocs)
+				allsp.Add(name);
+			GetParameters();
 			CreateFile(ns, classname, filename);
 		}
 
@@ -165,6 +171,7 @@ namespace DBHelper {
 						new CodeVariableReferenceExpression("connection")));
 					codemethod.Statements.Add(new CodeSnippetExpression("cmd.CommandText = \"" + sp + "\""));
 					codemethod.Statements.Add(new CodeSnippetExpression("cmd.CommandType = CommandType.StoredProcedure"));
+					CodeStatementCollection outputs = new CodeStatementCollection();
 					foreach (SqlParameter p in sp.Parameters)
 					{
 						CodeParameterDeclarationExpression param = new CodeParameterDeclarationExpression(
@@ -178,10 +185,17 @@ namespace DBHelper {
 							param.Direction = FieldDirection.Out;
 						}
 						codemethod.Parameters.Add(param);
+						// An out argument has no value to send; the size lets an output come back whole.
 						codemethod.Statements.Add(new CodeSnippetExpression(
-							string.Format("cmd.Parameters.Add(\"{0}\", SqlDbType.{1}).Value = {2}",
-							p.ParameterName, p.SqlDbType, p.ParameterName.Replace("@","")+"_param")));
-						
+							string.Format("cmd.Parameters.Add(\"{0}\", SqlDbType.{1}, {2}){3}",
+							p.ParameterName, p.SqlDbType, p.Size, param.Direction == FieldDirection.Out ? "" : ".Value = " + param.Name)));
+						if(param.Direction != FieldDirection.In)
+						{
+							codemethod.Statements.Add(new CodeSnippetExpression(string.Format(
+								"cmd.Parameters[\"{0}\"].Direction = ParameterDirection.{1}", p.ParameterName, p.Direction)));
+							outputs.Add(new CodeAssignStatement(new CodeVariableReferenceExpression(param.Name),
+								new CodeCastExpression(param.Type, new CodeSnippetExpression("cmd.Parameters[\"" + p.ParameterName + "\"].Value"))));
+						}
 					}
 					// The generated method opens the connection itself, so callers must pass it
 					// closed. The finally block closes it whether the call succeeds or throws.
@@ -280,6 +294,8 @@ namespace DBHelper {
 						new CodeVariableReferenceExpression("cmd"), "ExecuteNonQuery")));
 
 					tryBlock.TryStatements.Add(ifOp);
+					// The procedure's outputs go back to the ref and out arguments.
+					tryBlock.TryStatements.AddRange(outputs);
 					// Add the catch statements to the block.
 					CodeCatchClause ccc = new CodeCatchClause("ex",new CodeTypeReference("SqlException"));
 					ccc.Statements.Add(new CodeThrowExceptionStatement(

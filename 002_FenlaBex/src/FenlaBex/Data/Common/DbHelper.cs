@@ -35,9 +35,9 @@ namespace FenlaBex.Data.Common
         /// <returns>查询结果第一行第一列的值</returns>
         public Object ExecuteScalar(string SQL)
         {
-            // Callers compare the result against both null and DBNull.Value, so either may come
-            // back when there is no value.
-            return DataAccessFactory.CreateDataAccess().GetOneValue(SQL);
+            // No row gives null, a NULL value gives DBNull.Value: callers compare with both.
+            DataTable dt = ExecuteDataTable(SQL);
+            return dt.Rows.Count == 0 ? null : dt.Rows[0][0];
         }
     }
 }
