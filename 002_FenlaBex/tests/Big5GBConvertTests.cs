@@ -10,10 +10,10 @@ public class Big5GBConvertTests
     {
         string dir = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName());
         Directory.CreateDirectory(dir);
-        byte[] big5 = Encoding.GetEncoding(950).GetBytes("中文體育");
+        byte[] big5 = Encoding.GetEncoding(950).GetBytes("一個人在大學裡讀書，你好。");
         File.WriteAllBytes(Path.Combine(dir, "big5.txt"), big5);
         Big5GBConvert.Big52GB(dir + "\\big5.txt", dir + "\\out\\gb.txt");
-        Assert.Equal("中文體育", Encoding.GetEncoding(936).GetString(File.ReadAllBytes(Path.Combine(dir, "out", "gb.txt"))));
+        Assert.Equal("一個人在大學裡讀書，你好。", Encoding.GetEncoding(936).GetString(File.ReadAllBytes(Path.Combine(dir, "out", "gb.txt"))));
         Big5GBConvert.GB2Big5(dir + "\\out\\gb.txt", dir + "\\back.txt");
         Assert.Equal(big5, File.ReadAllBytes(Path.Combine(dir, "back.txt")));
     }

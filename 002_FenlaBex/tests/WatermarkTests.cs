@@ -59,6 +59,12 @@ public class WatermarkTests
                         dark++;
             Assert.True(dark > 20, dark.ToString());
         }
+
+        string jpeg = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName() + ".jpg");
+        using (Bitmap bm = new Bitmap(MakeImage(40, 20, Color.White)))
+            bm.Save(jpeg, ImageFormat.Jpeg);
+        using (Bitmap marked = (Bitmap)Watermarker.Instance(new[] { corner }).MarkIt(jpeg))
+            Assert.Equal(Color.Red.ToArgb(), marked.GetPixel(30, 12).ToArgb());
     }
 
     [Fact]
@@ -92,15 +98,9 @@ public class WatermarkTests
         Assert.Equal(1, saver.SaveByReplaceOrigin());
         Assert.Equal(Color.Red.ToArgb(), Pixel(file, 5, 5).ToArgb());
 
-        // The new folder is found by the last backslash. Image.FromFile checks that the file is
-        // there through MONO_IOMAP (photos/pic.png), then libgdiplus loads and saves the name as
-        // it is (MONO_IOMAP does not reach it), so both names hold the picture. The folder is made
-        // through MONO_IOMAP.
         Directory.CreateDirectory(Path.Combine(dir, "photos"));
-        MakeImage(Path.Combine(dir, "photos", "pic.png"), 100, 50, Color.White);
-        saver.Files = new[] { MakeImage(dir + "/photos\\pic.png", 100, 50, Color.White) };
+        saver.Files = new[] { MakeImage(Path.Combine(dir, "photos", "pic.png"), 100, 50, Color.White) };
         Assert.Equal(1, saver.SaveByAddNewFolder("Marked"));
-        Assert.True(Directory.Exists(Path.Combine(dir, "photos", "Marked")));
-        Assert.Equal(Color.Red.ToArgb(), Pixel(dir + "/photos\\Marked\\pic.png", 5, 5).ToArgb());
+        Assert.Equal(Color.Red.ToArgb(), Pixel(Path.Combine(dir, "photos", "Marked", "pic.png"), 5, 5).ToArgb());
     }
 }

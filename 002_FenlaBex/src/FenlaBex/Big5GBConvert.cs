@@ -5,9 +5,9 @@ namespace FenlaBex
 {
 
 	/// <summary>
-	/// Converts between the two encodings byte-pair by byte-pair through lookup tables. Both byte
-	/// and string forms go through Encoding.Default, so results depend on the machine's ANSI code
-	/// page.
+	/// Converts between the two encodings byte-pair by byte-pair through lookup tables. The string
+	/// forms go through Encoding.Default, so their results depend on the machine's ANSI code page;
+	/// the file forms convert the file's bytes as they are.
 	/// </summary>
 	public class Big5GBConvert
 	{
@@ -24,18 +24,18 @@ namespace FenlaBex
 		}
 
 		/// <summary>
-		/// 码表：每个双字节对在 (lead - 0xA0) * 510 + (trail - 1) * 2 处存放它在另一编码中的双字节对，
+		/// 码表：每个双字节对在 (lead - 0x81) * 510 + (trail - 1) * 2 处存放它在另一编码中的双字节对，
 		/// 另一编码没有的字存为 "??"。
 		/// </summary>
 		private static byte[] MakeTable(Encoding from, Encoding to)
 		{
-			byte[] table = new byte[96 * 510];
-			for(int lead = 0xA0; lead <= 0xFF; lead++)
+			byte[] table = new byte[127 * 510];
+			for(int lead = 0x81; lead <= 0xFF; lead++)
 			{
 				for(int trail = 1; trail <= 0xFF; trail++)
 				{
 					byte[] pair = to.GetBytes(from.GetString(new byte[] { (byte)lead, (byte)trail }));
-					int index = (lead - 0xA0) * 510 + (trail - 1) * 2;
+					int index = (lead - 0x81) * 510 + (trail - 1) * 2;
 					table[index] = pair.Length == 2 ? pair[0] : (byte)'?';
 					table[index + 1] = pair.Length == 2 ? pair[1] : (byte)'?';
 				}
@@ -64,9 +64,8 @@ namespace FenlaBex
 			// returned are converted.
 			byte[] outbuff = new byte[source.Length];
 			int length = source.Read(outbuff,0,outbuff.Length);
-			string temp = Encoding.Default.GetString(outbuff,0,length);
-			byte[] inbuff = Encoding.Default.GetBytes(Big52GB(temp));
-			target.Write(inbuff,0,inbuff.Length);
+			Convert(outbuff,length,Big5);
+			target.Write(outbuff,0,length);
 		}
 		/// <summary>
 		/// Big5文件转换到Gb2312文件
@@ -142,16 +141,24 @@ namespace FenlaBex
 		private static string Convert(string text,byte[] librarybuffer)
 		{
 			byte[] converting = Encoding.Default.GetBytes(text);
-			int length = converting.Length;
+			Convert(converting,converting.Length,librarybuffer);
+			return Encoding.Default.GetString(converting);
+		}
+
+		/// <summary>
+		/// 按码表转换字节的前 length 个
+		/// </summary>
+		private static void Convert(byte[] converting,int length,byte[] librarybuffer)
+		{
 			try
 			{
 				for(int i = 0; i < length; i ++)
 				{
 					byte[] Big5Letter = new byte[2];
 					char Letter1 = (char) converting[i];
-					// A byte of 0xA0 or above is taken as the lead byte of a two-byte character.
+					// A byte of 0x81 or above is taken as the lead byte of a two-byte character.
 					// The next byte is consumed as its trail byte.
-					if(Letter1 >= 0xA0)
+					if(Letter1 >= 0x81)
 					{
 						char Letter2 =(char) converting[++i];
 						// The pair 0xA1 0x40 is mapped straight to a full-width space instead of
@@ -161,8 +168,8 @@ namespace FenlaBex
 						else
 						{
 							// Each lead byte owns 510 table bytes, with two bytes per trail value.
-							// For example, lead 0xA1 and trail 0x41 give 1*510 + 0x40*2 = 638.
-							int index = (Letter1 - 0xA0)*510+(Letter2-1)*2;
+							// For example, lead 0x82 and trail 0x41 give 1*510 + 0x40*2 = 638.
+							int index = (Letter1 - 0x81)*510+(Letter2-1)*2;
 							Big5Letter[0] = librarybuffer[index];			
 							Big5Letter[1] = librarybuffer[index+1];
 						}
@@ -175,8 +182,6 @@ namespace FenlaBex
 			{
 				throw new Exception("发生错误：可能是转换的字符中包含非法字符！");
 			}
-			return Encoding.Default.GetString(converting);
-			
 		}
 
 		/// <summary>
@@ -197,9 +202,8 @@ namespace FenlaBex
 		{
 			byte[] outbuff = new byte[source.Length];
 			int length = source.Read(outbuff,0,outbuff.Length);
-			string temp = Encoding.Default.GetString(outbuff,0,length);
-			byte[] inbuff = Encoding.Default.GetBytes(GB2Big5(temp));
-			target.Write(inbuff,0,inbuff.Length);
+			Convert(outbuff,length,GB);
+			target.Write(outbuff,0,length);
 		}
 		/// <summary>
 		/// Gb2312文件转换到Big5文件

@@ -150,15 +150,17 @@ namespace FenlaBex.Watermark
 			}
 			else if(_saveMode==SaveModes.NewFolder)
 			{
-				// For example, C:\a\pic.jpg becomes C:\a\MarkedFile\pic.jpg, and the folder is
-				// created if missing. The path must contain a backslash.
-				String folder = sourceName.Substring(0, sourceName.LastIndexOf("\\"));
-				string newDir = string.Format("{0}\\{1}",folder,_newFolderName);
+				// For example, C:\a\pic.jpg becomes C:\a\MarkedFile\pic.jpg (/a/pic.jpg becomes
+				// /a/MarkedFile/pic.jpg where the host's separator is /), and the folder is
+				// created if missing. The path must contain a separator.
+				int slash = sourceName.LastIndexOfAny(new char[]{'\\',System.IO.Path.DirectorySeparatorChar});
+				String folder = sourceName.Substring(0, slash);
+				string newDir = string.Format("{0}{1}{2}",folder,sourceName[slash],_newFolderName);
 				if(!System.IO.Directory.Exists(newDir))
 				{
 					System.IO.Directory.CreateDirectory(newDir);
 				}
-				return newDir + sourceName.Substring(sourceName.LastIndexOf("\\"));
+				return newDir + sourceName.Substring(slash);
 			}
 			else
 				return sourceName;

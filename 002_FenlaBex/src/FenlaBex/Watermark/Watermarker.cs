@@ -64,9 +64,10 @@ namespace FenlaBex.Watermark
 				{
 					item = (ImageWatermark)wm;
 					temp = new Bitmap(_sourceImage);//基于上个绘制水印后的image
-					// The copy keeps the source DPI. Without it, GDI+ could scale the drawn
-					// watermark differently from the canvas.
-					temp.SetResolution(_sourceImage.HorizontalResolution,_sourceImage.VerticalResolution);
+					// The copy keeps the source DPI, where it has one. Without it, GDI+ could scale
+					// the drawn watermark differently from the canvas.
+					if(_sourceImage.HorizontalResolution > 0 && _sourceImage.VerticalResolution > 0)
+						temp.SetResolution(_sourceImage.HorizontalResolution,_sourceImage.VerticalResolution);
 					// This replaces the shared graphics, so it must run after DrawText has
 					// finished with the canvas.
 					_graphics = Graphics.FromImage(temp);
@@ -203,7 +204,10 @@ namespace FenlaBex.Watermark
 			int h=_sourceImage.Height;
 			
 			_bmImage = new Bitmap(w,h,PixelFormat.Format32bppArgb);
-			_bmImage.SetResolution(_sourceImage.HorizontalResolution,_sourceImage.VerticalResolution);
+			// A source with no resolution (a JPEG that libgdiplus wrote reads as 0 dpi) leaves the
+			// canvas its own.
+			if(_sourceImage.HorizontalResolution > 0 && _sourceImage.VerticalResolution > 0)
+				_bmImage.SetResolution(_sourceImage.HorizontalResolution,_sourceImage.VerticalResolution);
 			_graphics = Graphics.FromImage(_bmImage);
 
 			// Drawing at the source's own pixel size keeps a one-to-one copy. Positions from
