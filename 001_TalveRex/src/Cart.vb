@@ -20,8 +20,11 @@ Public Class Cart
         Dim arr 
         If HttpContext.Current.Request.Cookies("CharonCart") IsNot Nothing Then
                 arr = CookieToCart("CharonCart")
+        Else
+            Return 0
         End If
-        Dim total , arraycount , i ,  j , k As Integer
+        Dim total As Decimal
+        Dim arraycount , i ,  j , k As Integer
         total = 0
         arraycount = 0
         i = 0

@@ -7,6 +7,7 @@ using System;
 using System.Collections;
 using System.IO;
 using System.Net;
+using System.Text;
 using System.Text.RegularExpressions;
 using System.Threading;
 using System.Web;
@@ -57,7 +58,15 @@ public class WebHost : MarshalByRefObject
 		public override string GetPathInfo() { return ""; }
 		public override string GetRemoteAddress() { return context.Request.RemoteEndPoint.Address.ToString(); }
 		public override int GetLocalPort() { return context.Request.LocalEndPoint.Port; }
-		public override string GetKnownRequestHeader(int index) { return context.Request.Headers[GetKnownRequestHeaderName(index)]; }
+		public override string GetKnownRequestHeader(int index)
+		{
+			string value = context.Request.Headers[GetKnownRequestHeaderName(index)];
+			// A cookie comes back as SendUnknownResponseHeader sent it: its escaped UTF-8 bytes are decoded again, so the
+			// page reads the text it wrote (a client such as HttpWebRequest reads header bytes as Latin-1 and sends UTF-8).
+			if(index != HeaderCookie || value == null)
+				return value;
+			return Regex.Replace(value, "(%[89A-Fa-f][0-9A-Fa-f])+", delegate(Match m) { return HttpUtility.UrlDecode(m.Value, Encoding.UTF8); });
+		}
 		public override string GetUnknownRequestHeader(string name) { return context.Request.Headers[name]; }
 
 		public override string[][] GetUnknownRequestHeaders()
@@ -89,7 +98,7 @@ public class WebHost : MarshalByRefObject
 		{
 			if(string.Compare(name, "Content-Length", true) == 0 || string.Compare(name, "Transfer-Encoding", true) == 0)
 				return;
-			// HTTP headers carry ASCII: other characters (a Chinese redirect address) go percent-encoded in UTF-8.
+			// HTTP headers carry ASCII: other characters (a Chinese redirect address or cookie) go percent-encoded in UTF-8.
 			context.Response.Headers.Add(name, Regex.Replace(value, "[^\\x00-\\x7F]+", delegate(Match m) { return Uri.EscapeDataString(m.Value); }));
 		}
 
