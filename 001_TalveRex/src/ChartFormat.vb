@@ -154,7 +154,7 @@ Public Class ChartFormat
         kuan = thickness / 2
         ' Column 2 is a bar's fill and side colour, and column 1 is its gradient's second colour.
         Dim avgcolor(0 To UBound(total), 0 To 2) As String
-        For count = 1 To UBound(total) - 1
+        For count = 1 To UBound(total)
             avgcolor(count, 1) = RAGB()
             avgcolor(count, 2) = RAGB()
         Next
@@ -434,7 +434,7 @@ Public Class ChartFormat
         buttontop = 30
         Dim avgcolor(0 To UBound(total), 0 To 2) As String
 
-        For count = 1 To UBound(total) - 1
+        For count = 1 To UBound(total)
             avgcolor(count, 1) = RAGB()
             avgcolor(count, 2) = RAGB()
         Next

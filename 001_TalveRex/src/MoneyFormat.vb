@@ -14,7 +14,7 @@ Public Class MoneyFormat
         strS = "零壹贰叁肆伍陆柒捌玖"
         strC = "万仟佰拾亿仟佰拾万仟佰拾元角分"
         zeroCount = 0
-        If InStr(1, CStr(Convert.ToInt64((a * 100))), ".") <> 0 Then
+        If InStr(1, CStr(CDbl(a * 100)), ".") <> 0 Then
             YtoC = "此函数只能转换小数点后有两位以内的数！"
             Exit Function
         End If
@@ -73,6 +73,7 @@ Public Class MoneyFormat
 
     Function CChinese(ByVal StrEng As String) As String
         If ((Not IsNumeric(StrEng)) Or StrEng Like "*.*" Or StrEng Like "*-*") AndAlso Trim(StrEng) <> "" Then CChinese = "无效的数字" : Exit Function
+        If Trim(StrEng) = "" Then CChinese = "" : Exit Function
         Dim NumCh As String, IsChinese As String, Min As String
         NumCh = "零壹贰叁肆伍陆柒捌玖"
         IsChinese = " 拾佰仟 拾佰仟 拾佰仟 拾佰仟"

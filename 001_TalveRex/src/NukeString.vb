@@ -165,6 +165,7 @@ Public Class NukeString
         Dim ret As String = String.Empty
         If LenInput > length Then
             Dim newStart As Integer = Idx - CInt(Math.Ceiling(length / 2))
+            If newStart + length > LenInput Then newStart = LenInput - length
             If newStart > 0 Then
                 ret = "......" & input.Substring(newStart, length) & "......"
             Else

@@ -148,6 +148,7 @@ Public Class UploadFile
         strTempName = Now
         strTempName = Replace(strTempName, "-", "")
         strTempName = Replace(strTempName, ":", "")
+        strTempName = Replace(strTempName, "/", "")
         strTempName = Replace(strTempName, " ", "")
         strTempName = strTempName & GetRandomNumber(1, 1000)
         GetRandomFileName = strTempName & strExtName

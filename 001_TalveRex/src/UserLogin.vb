@@ -17,7 +17,7 @@ Public Class UserLogin
                 strCode = strCode & strNewAdd
             Loop
             HttpContext.Current.Response.Cookies("code").Value = strCode
-            HttpContext.Current.Response.Cookies("code").Expires = "December 31,2008"
+            HttpContext.Current.Response.Cookies("code").Expires = DateTime.Now.AddYears(1)
             HttpContext.Current.Request.Cookies.Set(HttpContext.Current.Response.Cookies("code"))
             '输出Cookie，随机码(12位)，纪录客人登陆IP
         End If
@@ -83,6 +83,7 @@ Public Class UserLogin
                     JcookieClientHy.Values("BCDLSJ") = DateTime.Now.ToString()
                     JcookieClientHy.Expires = DateTime.Now.AddMinutes(20)
                     HttpContext.Current.Response.Cookies.Add(JcookieClientHy)
+                    HttpContext.Current.Request.Cookies.Set(JcookieClientHy)
                     If DateDiff("n", Temp(1), ltmpDates) > iLimitWaitMinutes Then
                         HttpContext.Current.Application("online") = Replace(HttpContext.Current.Application("online"), OnlineList(intJ) & ",", "")
                         '将超时无动作人员信息删除

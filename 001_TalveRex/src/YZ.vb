@@ -69,7 +69,7 @@ Public Class YZ
         End If
         For c = 1 To Len(id)
             d = Mid(id, c, 1)
-            If d < "0" Or d > "9" Then
+            If (d < "0" Or d > "9") And Not (c = 18 And d = "X") Then
                 Return False
             End If
         Next
@@ -139,7 +139,7 @@ Public Class YZ
         Dim s As Integer
         Dim year As String = Mid(IDCard, 7, 2)
         Dim nowyear As Date = Now.AddYears(-14)
-        If year >= Mid(nowyear.Year, 3, 2) Then
+        If CInt("19" & year) >= nowyear.Year Then
             IDCard = Mid(IDCard, 1, 6) & "18" & Mid(IDCard, 7, 9)
         Else
             IDCard = Mid(IDCard, 1, 6) & "19" & Mid(IDCard, 7, 9)

@@ -17,7 +17,7 @@ Public Class cRandom
             tmpRandom = RangedRandom(lowerBound, upperBound)
             If Not duplicates Then
                 tmpFlag = False
-                For j = 0 To UBound(tmpArray)
+                For j = 0 To i - 1
                     If tmpRandom = tmpArray(j) Then
                         tmpFlag = True
                         Exit For

@@ -16,6 +16,7 @@ Public Class ChartTests
             Assert.Contains("<v:", zzt)
             Assert.Contains("C3", zzt)
             Assert.EndsWith("</body></html>", zzt)
+            Assert.DoesNotContain("fillcolor=''", zzt)
         Next
 
         Dim lines(2, 1) As Object
@@ -29,6 +30,8 @@ Public Class ChartTests
         Dim bt = c.BT(pie, 400, 300, 500, 400, "A")
         Assert.Contains("<v:shape", bt)
         Assert.Contains("75", bt)
+        Assert.DoesNotContain("fillcolor=''", bt)
+        Assert.DoesNotContain("color2=''", bt)
         Assert.Matches("^#[0-9a-f]{1,2}[0-9a-f]{1,2}[0-9a-f]{1,2}$", c.RAGB())
     End Sub
 End Class

@@ -7,6 +7,10 @@ Public Class StringTests
         Assert.Equal("壹仟贰佰叁拾肆元伍角陆分", m.YtoC(1234.56D))
         Assert.Equal("壹仟贰佰叁拾肆", m.CChinese("1234"))
         Assert.Equal("无效的数字", m.CChinese("12.5"))
+        Assert.Equal("", m.CChinese(""))
+        Assert.Equal("此函数只能转换小数点后有两位以内的数！", m.YtoC(12.345D))
+        Assert.Equal("壹拾贰元伍角整", m.YtoC(12.5D))
+        Assert.Equal("壹拾贰元叁角肆分", m.YtoC(12.34D))
     End Sub
 
     <Fact>
@@ -16,6 +20,7 @@ Public Class StringTests
         Assert.Equal(3, NukeString.GetGBLength("中a"))
         Assert.Equal(5, CStr(NukeString.GetRandomNext(5)).Length)
         Assert.Equal("中文<Font Color=Red>字</Font>符......", NukeString.GetSubStringKeyWordLength("中文字符串测试", "字", 4))
+        Assert.Equal("......klmnopq<Font Color=Red>rs</Font>t......", NukeString.GetSubStringKeyWordLength("abcdefghijklmnopqrst", "rs", 10))
         Assert.Equal("中文字符...", NukeString.GetSubStringLength("中文字符串测试", 4))
         Assert.Equal("&lt;a&gt; &amp; &quot;b&quot;", NukeString.HTMLEncode("<a> & ""b"""))
         Assert.True(NukeString.IsDateTimeShort("2024-03-05") And NukeString.IsDecimal("1.5") And NukeString.IsEmail("a@b.com") And NukeString.IsGUID(Guid.NewGuid().ToString()) And NukeString.IsNumber("123"))
@@ -85,9 +90,10 @@ Public Class StringTests
         Assert.True(y.IsValidEmail("a.b@c.com"))
         Assert.False(y.IsValidEmail("a@@c"))
         Assert.Equal("11010519000101001X", y.GetNewIDCard("110105000101001"))
+        Assert.Equal("110105198503120311", y.GetNewIDCard("110105850312031"))
         Assert.True(y.idcard_check("110105491231002", "1949-12-31", 0))
         Assert.False(y.idcard_check("110105491231002", "1949-12-30", 0))
-        Assert.False(y.idcard_check("11010519491231002X", "1949-12-31", 0))
+        Assert.True(y.idcard_check("11010519491231002X", "1949-12-31", 0))
         Assert.False(y.idcard_check("1101", "1949-12-31", 0))
     End Sub
 
@@ -100,5 +106,6 @@ Public Class StringTests
         Dim values = CType(r.RangedRandomArray(1, 10, 4, False), Object())
         Assert.Equal(5, values.Distinct().Count())
         Assert.All(values, Sub(v) Assert.InRange(CInt(v), 1, 9))
+        Assert.Equal({0, 1, 2, 3, 4}, CType(r.RangedRandomArray(0, 5, 4, False), Object()).Select(Function(v) CInt(v)).OrderBy(Function(v) v).ToArray())
     End Sub
 End Class

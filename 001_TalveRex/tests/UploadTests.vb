@@ -26,7 +26,7 @@ Public Class UploadTests
         If HttpContext.Current.Request("dir") <> "none" Then upload.UploadDir = HttpContext.Current.Server.MapPath(HttpContext.Current.Request("dir"))
         upload.AllowOverWrite = HttpContext.Current.Request("overwrite") = "1"
         Directory.CreateDirectory(HttpContext.Current.Server.MapPath("files"))
-        If upload.Upload(page.File, False) Then Return upload.OrgFileName & ">" & upload.NewFileName & ":" & IO.File.ReadAllText(Path.Combine(upload.UploadDir, upload.NewFileName))
+        If upload.Upload(page.File, HttpContext.Current.Request("random") = "1") Then Return upload.OrgFileName & ">" & upload.NewFileName & ":" & IO.File.ReadAllText(Path.Combine(upload.UploadDir, upload.NewFileName))
         Return upload.ErrMsg
     End Function
 
@@ -55,6 +55,7 @@ Public Class UploadTests
             Assert.Equal("r.doc>r.doc:report", site.Upload("UploadTests.File.page", "C:\docs\r.doc", "application/msword", report, "?dir=files"))
             Assert.Equal("对不起，服务器上此文件已经存在!", site.Upload("UploadTests.File.page", "r.doc", "application/msword", report, "?dir=files"))
             Assert.Equal("r.doc>r.doc:report", site.Upload("UploadTests.File.page", "r.doc", "application/msword", report, "?dir=files&overwrite=1"))
+            Assert.Matches("^r\.doc>[0-9]+\.doc:report$", site.Upload("UploadTests.File.page", "r.doc", "application/msword", report, "?dir=files&random=1"))
             Assert.Equal("对不起，只允许上传以下格式的文件doc,jpg,gif,zip!", site.Upload("UploadTests.File.page", "r.exe", "application/octet-stream", report, "?dir=files"))
             Assert.StartsWith("对不起，只允许上传小于10字节的文件", site.Upload("UploadTests.File.page", "big.zip", "application/zip", New Byte(10) {}, "?dir=files"))
             Assert.Equal("没有上传文件", site.Upload("UploadTests.File.page", "", "application/octet-stream", New Byte() {}, "?dir=files"))

@@ -49,14 +49,18 @@ Public Class UserTests
             Dim visit = site.Run("UserTests.Visit").Split("#"c)
             Assert.Matches("^客人\|[^|]+\|[0-9]{12}\|127\.0\.0\.1\|客户\|客户编号,$", visit(0))
             Assert.Equal("0", visit(1))
+            Assert.Equal(visit(0).Split("|"c)(2), site.Run("UserTests.Visit").Split("|"c)(2))
             Assert.Equal("1#张三(10.0.0.1),客户(10.0.0.2),#1", site.Run("UserTests.Members"))
-            site.Cookies.Add(New Cookie("code", "c1", "/", "127.0.0.1"))
+            site.Cookies.Add(New Uri("http://127.0.0.1/"), New Cookie("code", "c1"))
             Assert.StartsWith("客人|", site.Run("UserTests.LoginOut"))
         End Using
     End Sub
 
     <Fact>
     Public Sub GuardTurnsAwayUnknownUsers()
+        Using site As New Site()
+            Assert.StartsWith("/LoginOut.aspx", site.Run("UserTests.GuardOld"))
+        End Using
         Using site As New Site()
             site.Cookies.Add(New Cookie("code", "c9", "/", "127.0.0.1"))
             site.Run("UserTests.Members")
