@@ -69,12 +69,20 @@ namespace DBHelper {
 			reader.Close();
 		}
 
-		public CompilerResults Compile(string[] storedprocs, string ns, string classname, string asmname)
+		/// <summary>
+		/// Loads only the named procedures, with their parameters.
+		/// </summary>
+		private void GetSPs(string[] storedprocs)
 		{
 			allsp.Clear();
 			foreach (string name in storedprocs)
 				allsp.Add(name);
 			GetParameters();
+		}
+
+		public CompilerResults Compile(string[] storedprocs, string ns, string classname, string asmname)
+		{
+			GetSPs(storedprocs);
 			return Compile(ns, classname, asmname);
 		}
 
@@ -98,10 +106,7 @@ namespace DBHelper {
 
 		public void CreateFile(string[] storedprocs, string ns, string classname, string filename)
 		{
-			allsp.Clear();
-			foreach (string name in storedprocs)
-				allsp.Add(name);
-			GetParameters();
+			GetSPs(storedprocs);
 			CreateFile(ns, classname, filename);
 		}
 
