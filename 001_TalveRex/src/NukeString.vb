@@ -61,9 +61,9 @@ Public Class NukeString
 
             i = asc(0)
 
-            j = asc(1)
+            j = If(asc.Length > 1, asc(1), 0)
 
-            k = i * 256 + j - 65536
+            k = If(asc.Length > 1, i * 256 + j - 65536, i)
 
             If k > 0 AndAlso k < 160 Then
 

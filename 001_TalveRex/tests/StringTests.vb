@@ -17,6 +17,7 @@ Public Class StringTests
     Public Sub NukeStringFunctions()
         Assert.Equal("2024年03月05日 14点07分09秒", NukeString.FormatDate("2024-03-05 14:07:09", 3))
         Assert.Equal("zhrmghg", NukeString.GB2Spell("中华人民共和国"))
+        Assert.Equal("zwABC 1", NukeString.GB2Spell("中文ABC 1"))
         Assert.Equal(3, NukeString.GetGBLength("中a"))
         Assert.Equal(5, CStr(NukeString.GetRandomNext(5)).Length)
         Assert.Equal("中文<Font Color=Red>字</Font>符......", NukeString.GetSubStringKeyWordLength("中文字符串测试", "字", 4))

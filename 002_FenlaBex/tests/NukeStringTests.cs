@@ -8,5 +8,6 @@ public class NukeStringTests
     {
         Assert.Equal("zhrmghg", NukeString.GB2Spell("中华人民共和国"));
         Assert.Equal("ab", NukeString.GB2Spell("啊芭"));
+        Assert.Equal("zwABC 1", NukeString.GB2Spell("中文ABC 1"));
     }
 }

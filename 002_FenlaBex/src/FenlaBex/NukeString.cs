@@ -77,9 +77,9 @@ namespace FenlaBex
 			{ 
 				cstring = System.Text.Encoding.Default.GetBytes(strArray[i].ToString()); 
 				Code1 = (short)(cstring[0]); 
-				Code2 = (short)(cstring[1]); 
-				// Values 1 to 159 are kept as the character itself.
-				Value = Code1 * 256 + Code2 - 65536; if (Value > 0 && Value < 160) 
+				Code2 = cstring.Length > 1 ? (short)(cstring[1]) : 0; 
+				// Values 1 to 159 are kept as the character itself; a character of one byte is its own value.
+				Value = cstring.Length > 1 ? Code1 * 256 + Code2 - 65536 : Code1; if (Value > 0 && Value < 160) 
 				{ 
 					Chars = Chars + strArray[i]; 
 				} 
