@@ -61,10 +61,10 @@ Public Class TimeFormat
         If arrDate(0) > 2011 Or arrDate(0) < 1900 Then Throw New NotSupportedException("本函数只提供1900年至2011年的日历转换！")
 
 
-        ' Each year's string is read by position. Characters 1-12 give month lengths (digit 0 or 1
-        ' added to 29). Character 13 gives the leap month's length. Character 14 is a hex digit
-        ' naming the leap month. Characters 15-16 and 17-18 give the solar month and day of lunar
-        ' new year.
+        ' Each year's string is read by position. Characters 1-13 give the lengths of the year's
+        ' months in calendar order (digit 0 or 1 added to 29), the leap month right after the month
+        ' it repeats. Character 14 is a hex digit naming the leap month, 0 for none. Characters
+        ' 15-16 and 17-18 give the solar month and day of lunar new year.
         Dim mYearStr(2011) As String
         Dim mNLMont, mNLDay, mYDay, i As Integer
         Dim mYDate As Date
@@ -85,13 +85,13 @@ Public Class TimeFormat
         mYearStr(1911) = "101001001101160130"
         mYearStr(1912) = "101001001101000218"
         mYearStr(1913) = "110100100101000206"
-        mYearStr(1914) = "110101010100150126"
+        mYearStr(1914) = "110101010010150126"
         mYearStr(1915) = "101101010101000214"
-        mYearStr(1916) = "010101101010000204"
+        mYearStr(1916) = "110101101010000203"
         mYearStr(1917) = "100101101101020123"
         mYearStr(1918) = "100101011011000211"
         mYearStr(1919) = "010010011011170201"
-        mYearStr(1920) = "010010011011000220"
+        mYearStr(1920) = "010010010111000220"
         mYearStr(1921) = "101001001011000208"
         mYearStr(1922) = "101100100101150128"
         mYearStr(1923) = "011010100101000216"
@@ -160,7 +160,7 @@ Public Class TimeFormat
         mYearStr(1986) = "011011010100000209"
         mYearStr(1987) = "101011011010060129"
         mYearStr(1988) = "101010110110000217"
-        mYearStr(1989) = "100100110111000206"
+        mYearStr(1989) = "100101010111000206"
         mYearStr(1990) = "010010010111150127"
         mYearStr(1991) = "010010010111000215"
         mYearStr(1992) = "011001001011000204"
@@ -182,12 +182,13 @@ Public Class TimeFormat
         mYearStr(2008) = "100100101101000207"
         mYearStr(2009) = "110010010101150126"
         mYearStr(2010) = "101010010101000214"
-        mYearStr(2011) = "101101001010000214"
+        mYearStr(2011) = "101101001010000203"
 
         mYear = CType(arrDate(0), Integer)
 
         ' Starts from the solar date of lunar new year, then adds the whole lunar months before
-        ' the given month. Each month adds 29 plus its digit.
+        ' the given month, the leap month too when the given month comes after it. Each month adds
+        ' 29 plus its digit.
         If (ChgType = TimeFormat.ChgType.阴历转阳历) Then
             mNLMont = CType(Val(Mid(mYearStr(mYear), 15, 2)), Integer) '农历月份
             mNLDay = CType(Val(Mid(mYearStr(mYear), 17, 2)), Integer) '农历日数
@@ -199,6 +200,7 @@ Public Class TimeFormat
                 '加上农历月份中已过天数
                 mNLDay = mNLDay + 29 + CType(Val(Mid(mYearStr(arrDate(0)), i, 1)), Integer)
             Next i
+            If Mid(mYearStr(mYear), 14, 1) <> "0" And arrDate(1) > Val("&H" & Mid(mYearStr(mYear), 14, 1)) Then mNLDay = mNLDay + 29 + CType(Val(Mid(mYearStr(mYear), arrDate(1), 1)), Integer)
 
 
             '返回阳历日期
@@ -228,17 +230,19 @@ Public Class TimeFormat
 
             Loop
             ' Walks forward mYDay days from the first day of the first month. A month ends when
-            ' the day reaches 30 plus its digit, so digit 0 gives 29 days.
+            ' the day reaches 30 plus the digit at its position, so digit 0 gives 29 days.
             mNLDay = 1
             mNLMont = 1
             Dim Runyue As Boolean = False
+            Dim mPos As Integer = 1
             For i = 1 To mYDay '判断日期落在哪天
                 mNLDay = mNLDay + 1
-                If (mNLDay = 30 + CType(Mid(mYearStr(mYear), mNLMont, 1), Double) Or Runyue And mNLDay = 30 + CType(Mid(mYearStr(mYear), 13, 1), Double)) Then
+                If (mNLDay = 30 + CType(Mid(mYearStr(mYear), mPos, 1), Double)) Then
                     ' Hex lets months 10-12 fit in one character. A value of 0 never matches,
                     ' because mNLMont starts at 1 and only grows. After the named month ends, the
-                    ' leap month repeats the same month number, using the length from character
-                    ' 13.
+                    ' leap month repeats the same month number, using the length from the next
+                    ' position.
+                    mPos = mPos + 1
                     If (Not Runyue And mNLMont = Val("&H" & Mid(mYearStr(mYear), 14, 1))) Then
                         Runyue = True   '判断闰月
                     Else

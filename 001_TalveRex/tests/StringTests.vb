@@ -82,6 +82,9 @@ Public Class StringTests
         Assert.Equal(90, t.TimeDiff("10:00:30", "09:59:00"))
         Assert.Equal("2008-1-1", t.GetChgDate("2008-02-07", TimeFormat.ChgType.阳历转阴历))
         Assert.Equal(#2/7/2008#, CDate(t.GetChgDate("2008-01-01", TimeFormat.ChgType.阴历转阳历)))
+        Assert.Equal(#10/3/2009#, CDate(t.GetChgDate("2009-8-15", TimeFormat.ChgType.阴历转阳历)))
+        Assert.Equal("2009-6-1", t.GetChgDate("2009-07-22", TimeFormat.ChgType.阳历转阴历))
+        Assert.Equal("2011-1-1", t.GetChgDate("2011-02-03", TimeFormat.ChgType.阳历转阴历))
         Assert.Throws(Of NotSupportedException)(Function() t.GetChgDate("2012-01-01", TimeFormat.ChgType.阳历转阴历))
     End Sub
 
