@@ -66,7 +66,7 @@ Public Class FormValidator
             str.Append("<div id=""progressbar1" & TextBox.UniqueID & """ style=""PADDING-LEFT:5px;FONT-SIZE:12px;OVERFLOW:hidden;WIDTH:1px;COLOR:white;HEIGHT:14px;BACKGROUND-COLOR:navy""></div>" & vbCrLf)
             str.Append("<div id=""progressbar2" & TextBox.UniqueID & """ style=""PADDING-LEFT:5px;FONT-SIZE:12px;OVERFLOW:hidden;COLOR:white;HEIGHT:14px;BACKGROUND-COLOR:#99cc66""></div>" & vbCrLf)
             ' This call runs as the page is parsed, so the Literal must render after the TextBox.
-            str.Append("<script>textCounter(document.getElementById(""" & TextBox.UniqueID & """),""progressbar1" & TextBox.UniqueID & """," & StrLength.ToString() & ",""progressbar2" & TextBox.UniqueID & """)</script>" & vbCrLf)
+            str.Append("<script>textCounter(document.getElementById(""" & TextBox.ClientID & """),""progressbar1" & TextBox.UniqueID & """," & StrLength.ToString() & ",""progressbar2" & TextBox.UniqueID & """)</script>" & vbCrLf)
             Literal.Text = str.ToString
         Else
 
@@ -87,10 +87,10 @@ Public Class FormValidator
 
             ' The box shows the limit minus the current length. A limit of 200 with 30 typed shows
             ' 170.
-            TextBox.Attributes("onKeyDown") = "textCounter(document.getElementById(""" & TextBox.UniqueID & """),document.getElementById(""remLen" & TextBox.UniqueID & """)," & StrLength.ToString() & ");"
-            TextBox.Attributes("onKeyUp") = "textCounter(document.getElementById(""" & TextBox.UniqueID & """),document.getElementById(""remLen" & TextBox.UniqueID & """)," & StrLength.ToString() & ");"
+            TextBox.Attributes("onKeyDown") = "textCounter(document.getElementById(""" & TextBox.ClientID & """),document.getElementById(""remLen" & TextBox.UniqueID & """)," & StrLength.ToString() & ");"
+            TextBox.Attributes("onKeyUp") = "textCounter(document.getElementById(""" & TextBox.ClientID & """),document.getElementById(""remLen" & TextBox.UniqueID & """)," & StrLength.ToString() & ");"
 
-            Literal.Text = "共可输入" & StrLength.ToString() & "字，还剩 <input readonly type=""text"" name=""remLen" & TextBox.UniqueID & """ size=""3"" maxlength=""3"" value=""" & StrLength.ToString() & """ class=""editbox1"">字。"
+            Literal.Text = "共可输入" & StrLength.ToString() & "字，还剩 <input readonly type=""text"" name=""remLen" & TextBox.UniqueID & """ id=""remLen" & TextBox.UniqueID & """ size=""3"" maxlength=""3"" value=""" & StrLength.ToString() & """ class=""editbox1"">字。"
 
         End If
     End Sub
@@ -161,7 +161,7 @@ Public Class FormValidator
         strJs.Append("DS_ScrollText="" ""+DS_ScrollText;" & vbCrLf)
         strJs.Append("function DS_ButtonScroll(){" & vbCrLf)
         ' Rotates the text left by the counter, so "abc" at counter 1 shows "bca".
-        strJs.Append("document.ds_form.ds_scrollb.value=DS_ScrollText.substring(DS_ScrollCounter,DS_ScrollText.length)+DS_ScrollText.substring(0,DS_ScrollCounter);;" & vbCrLf)
+        strJs.Append("document.getElementsByName(""ds_scrollb"")[0].value=DS_ScrollText.substring(DS_ScrollCounter,DS_ScrollText.length)+DS_ScrollText.substring(0,DS_ScrollCounter);;" & vbCrLf)
         strJs.Append("DS_ScrollCounter++;" & vbCrLf)
         strJs.Append("DS_ScrollCounter%=(DS_ScrollText.length);" & vbCrLf)
         strJs.Append("setTimeout(""DS_ButtonScroll()"",DS_Speed);" & vbCrLf)

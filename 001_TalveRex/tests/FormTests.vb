@@ -11,7 +11,13 @@ Public Class FormTests
         box.ID = "Box"
         name.ID = "Name"
         save.ID = "Save"
-        For Each control As Control In New Control() {bar, barText, box, boxText, name, save}
+        ' The counted boxes sit in a naming container, as on a master page's content page.
+        Dim part As New UserControl()
+        part.ID = "Part"
+        For Each control As Control In New Control() {bar, barText, box, boxText}
+            part.Controls.Add(control)
+        Next
+        For Each control As Control In New Control() {part, name, save}
             page.Form.Controls.Add(control)
         Next
         Dim validator As New FormValidator()
@@ -36,16 +42,17 @@ Public Class FormTests
     Public Sub FormValidatorPutsItsScriptsAndAttributesOnThePage()
         Using site As New Site()
             Dim page = site.Run("FormTests.Helpers.page")
-            Assert.Contains("name=""Bar"" id=""Bar"" onKeyDown=""textCounter(this,&#39;progressbar1Bar&#39;,100,&#39;progressbar2Bar&#39;)""", page)
-            Assert.Contains("<script>textCounter(document.getElementById(""Bar""),""progressbar1Bar"",100,""progressbar2Bar"")</script>", page)
+            Assert.Contains("name=""Part$Bar"" id=""Part_Bar"" onKeyDown=""textCounter(this,&#39;progressbar1Part$Bar&#39;,100,&#39;progressbar2Part$Bar&#39;)""", page)
+            Assert.Contains("<script>textCounter(document.getElementById(""Part_Bar""),""progressbar1Part$Bar"",100,""progressbar2Part$Bar"")</script>", page)
             Assert.Contains("function textCounter(field,counter,maxlimit,linecounter) {", page)
             Assert.DoesNotContain("function textCounter(field, countfield, maxlimit)", page)
-            Assert.Contains("name=""Box"" id=""Box"" onKeyDown=""textCounter(document.getElementById(&quot;Box&quot;),document.getElementById(&quot;remLenBox&quot;),50);""", page)
-            Assert.Contains("共可输入50字，还剩 <input readonly type=""text"" name=""remLenBox"" size=""3"" maxlength=""3"" value=""50"" class=""editbox1"">字。", page)
+            Assert.Contains("name=""Part$Box"" id=""Part_Box"" onKeyDown=""textCounter(document.getElementById(&quot;Part_Box&quot;),document.getElementById(&quot;remLenPart$Box&quot;),50);""", page)
+            Assert.Contains("共可输入50字，还剩 <input readonly type=""text"" name=""remLenPart$Box"" id=""remLenPart$Box"" size=""3"" maxlength=""3"" value=""50"" class=""editbox1"">字。", page)
             Assert.Contains("name=""Name"" id=""Name"" onkeypress=""return handleEnter(this, event);""", page)
             Assert.Contains("id=""Save"" onkeypress=""return handleEnter(this, event);""", page)
             Assert.Contains("function handleEnter (field, event) {", page)
             Assert.Contains("var DS_ScrollText=""欢迎光临"";", page)
+            Assert.Contains("document.getElementsByName(""ds_scrollb"")[0].value=", page)
         End Using
     End Sub
 
