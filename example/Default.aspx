@@ -1,6 +1,6 @@
 <%@ Page Language="C#" %>
 <%@ Import Namespace="FenlaBex" %>
-<html><body>
+<html><head><meta charset="utf-8"></head><body>
 <h1>Back end example</h1>
 <p>TalveRex MoneyFormat.CChinese("1234"): <%= new TalveRex.MoneyFormat().CChinese("1234") %></p>
 <p>TalveRex NukeString.Number2ChineseUpper(2024): <%= TalveRex.NukeString.Number2ChineseUpper(2024) %></p>
