@@ -69,7 +69,7 @@ Public Class Cart
                 End If
 
             Next
-        strtemp = Left(strtemp, Len(strtemp) - 1)
+        If strtemp <> "" Then strtemp = Left(strtemp, Len(strtemp) - 1)
         HttpContext.Current.Response.Cookies(cookiename).Value = strtemp
 	        Catch
 		End Try 
@@ -84,7 +84,7 @@ Public Class Cart
         arrTemp = Split(strTemp, "|") '用|把字符串分离为数组
         For intI = 0 To UBound(arrTemp)
             arrLineItem = Split(arrTemp(intI), "^") '将每个商品的各项加入到数组中
-            For intJ = 0 To 14
+            For intJ = 0 To UBound(arrLineItem)
                 If arrLineItem(intJ) <> "" Then
                     CCcart(intJ, intI) = arrLineItem(intJ)
                 Else

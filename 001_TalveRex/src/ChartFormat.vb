@@ -47,8 +47,8 @@ Public Class ChartFormat
                              "<TABLE border='0' cellspacing='1' cellpadding='0'>" & vbNewLine)
 
 
-            ' Each value is converted to Integer for this comparison, so Maxnum is an Integer.
-            For Each TMP As Integer In ChartValues
+            ' Each value is converted to Double for this comparison, so Maxnum keeps its fraction.
+            For Each TMP As Double In ChartValues
                 If TMP > Maxnum Then Maxnum = TMP
             Next
             Dim PERINCNUM
@@ -401,12 +401,13 @@ Public Class ChartFormat
             strbuffer.Append("<v:textbox inset='0px,0px,0px,0px'><table cellspacing='3' cellpadding='0' width='100%' height='100%'><tr><td align='left'>" & total(count, 0) & "</td></tr></table></v:textbox></v:shape>")
         Next
         buttontop = 30
-        ' The legend is 30 px per series plus 20 px; 3 series give 110 px.
-        strbuffer.Append("<v:rect id='_x0000_s1025' style='position:absolute;left:" & (table_x + all_width + 20) & "px;top:" & table_y & "px;width:100px;height:" & line_no * buttontop + 20 & "px;z-index:1'/>")
+        ' The legend is 30 px per series plus 20 px; 3 series give 110 px. It starts 20 px right of
+        ' the plot, which begins kuan px right of table_x.
+        strbuffer.Append("<v:rect id='_x0000_s1025' style='position:absolute;left:" & (table_x + kuan + all_width + 20) & "px;top:" & table_y & "px;width:100px;height:" & line_no * buttontop + 20 & "px;z-index:1'/>")
         For count = 1 To line_no
-            strbuffer.Append("<v:shape id='_x0000_s1025' type='#_x0000_t202' alt='' style='position:absolute;left:" & (table_x + all_width + 25) & "px;top:" & (table_y + 10 + (count - 1) * buttontop) & "px;width:60px;height:" & buttontop & "px;z-index:1'>")
+            strbuffer.Append("<v:shape id='_x0000_s1025' type='#_x0000_t202' alt='' style='position:absolute;left:" & (table_x + kuan + all_width + 25) & "px;top:" & (table_y + 10 + (count - 1) * buttontop) & "px;width:60px;height:" & buttontop & "px;z-index:1'>")
             strbuffer.Append("<v:textbox inset='0px,0px,0px,0px'><table cellspacing='3' cellpadding='0' width='100%' height='100%'><tr><td align='left'>" & childtotal(count, 5) & "</td></tr></table></v:textbox></v:shape>")
-            strbuffer.Append("<v:rect id='_x0000_s1040' alt='' style='position:absolute;left:" & (table_x + all_width + 80) & "px;top:" & (table_y + 10 + (count - 1) * buttontop + 4) & "px;width:30px;height:20px;z-index:1' fillcolor='" & childtotal(count, 1) & "'><v:fill color2='" & childtotal(count, 1) & "' rotate='t' focus='100%' type='gradient'/></v:rect>")
+            strbuffer.Append("<v:rect id='_x0000_s1040' alt='' style='position:absolute;left:" & (table_x + kuan + all_width + 80) & "px;top:" & (table_y + 10 + (count - 1) * buttontop + 4) & "px;width:30px;height:20px;z-index:1' fillcolor='" & childtotal(count, 1) & "'><v:fill color2='" & childtotal(count, 1) & "' rotate='t' focus='100%' type='gradient'/></v:rect>")
         Next
 
         strbuffer.Append("</body></html>")
@@ -517,7 +518,7 @@ Public Class ChartFormat
 
     'private functions:
     Private Function getNum() As String
-        Dim newRan As New Random(CInt(Rnd()))
+        Dim newRan As New Random(CInt(Rnd() * Integer.MaxValue))
         ' Next excludes 254, so each part is 0 to 253, written in hex without zero padding.
         getNum = Convert.ToString(newRan.Next(0, 254), 16)
     End Function
@@ -534,7 +535,9 @@ Public Class ChartFormat
         i = 0
         While i <= num - 1
             tmpNum = ranNum.Next(minValue, maxValue)
-            arrNum(i) = getNum(arrNum, tmpNum, minValue, maxValue, ranNum)
+            Dim drawn(i - 1) As Integer
+            Array.Copy(arrNum, drawn, i)
+            arrNum(i) = getNum(drawn, tmpNum, minValue, maxValue, ranNum)
             ' This only increments i. The Min result is discarded.
             System.Math.Min(System.Threading.Interlocked.Increment(i), i - 1)
         End While
@@ -546,9 +549,8 @@ Public Class ChartFormat
         Dim i As Integer
         i = 0
         ' Every slot is scanned. On a match a new number is drawn and the recursive call rescans
-        ' the whole array before this scan continues. Slots not yet filled hold 0 and count as
-        ' taken. If the range has no unused value left, the recursion never ends and the stack
-        ' overflows.
+        ' the whole array before this scan continues. Only the values drawn so far are passed in.
+        ' If the range has no unused value left, the recursion never ends and the stack overflows.
         While i <= (arrNum.Length - 1)
             If arrNum(i) = tmp Then
                 tmp = ra.Next(minValue, maxValue)

@@ -49,7 +49,7 @@ Public Class ClassUpPic
     Public Function GetSavedFileName() As String
         If vPicFile.PostedFile.FileName = "" Then
             Throw New NotSupportedException("文件为空，请您选择上传的图片文件！")
-        ElseIf Left(vPicFile.PostedFile.ContentType, 5) <> "image" Then
+        ElseIf Left(vPicFile.PostedFile.ContentType, 5) <> "image" OrElse InStr(",jpg,jpeg,gif,png,bmp,ico,", "," & LCase(GetRightByChar(vNewPicName, ".")) & ",") = 0 Then
             Throw New NotSupportedException("文件格式不合法，请选取有效的图片文件！" & vPicFile.PostedFile.ContentType)
         ElseIf vPicFile.PostedFile.ContentLength > vUpFileSize Then
             Dim tmpSize As Decimal
@@ -63,7 +63,7 @@ Public Class ClassUpPic
         PicMax = Image.FromFile(HttpContext.Current.Server.MapPath(vUpPicPath & "/max/") & vNewPicName)
 
         '如果不是gif 或png 格式的缩小文件 图片 且图片的size 大于 设置的宽度 文件格式为png
-        If Not (PicMax.RawFormat Is Imaging.ImageFormat.Gif Or PicMax.RawFormat Is Imaging.ImageFormat.Png) _
+        If Not (PicMax.RawFormat.Equals(Imaging.ImageFormat.Gif) Or PicMax.RawFormat.Equals(Imaging.ImageFormat.Png)) _
             AndAlso (PicMax.Height > vSmallPicSize Or PicMax.Width > vSmallPicSize) Then
             vTmpPicName = System.Guid.NewGuid.ToString & ".png"
             vPicMax = PicMax
@@ -73,7 +73,9 @@ Public Class ClassUpPic
         End If
 
 
-        GetMinPic(PicMax).Save(HttpContext.Current.Server.MapPath(vUpPicPath & "/min/") & vNewPicName, Imaging.ImageFormat.Jpeg)
+        PicMin = GetMinPic(PicMax)
+        PicMin.Save(HttpContext.Current.Server.MapPath(vUpPicPath & "/min/") & vNewPicName, Imaging.ImageFormat.Jpeg)
+        PicMin.Dispose()
         PicMax.Dispose()   '释放源图片
         If vTmpPicName <> "" Then
             System.IO.File.Delete(HttpContext.Current.Server.MapPath(vUpPicPath & "/max/") & vTmpPicName)

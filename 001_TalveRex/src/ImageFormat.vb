@@ -48,7 +48,9 @@ Public Class ImageFormat
 
         ' The fill must come before the source is drawn, so the margins and any transparent source
         ' pixels show bgColor.
-        newGraphics.FillRectangle(New SolidBrush(bgColor), 0, 0, NewWidth, NewHeight)
+        Using bgBrush As New SolidBrush(bgColor)
+            newGraphics.FillRectangle(bgBrush, 0, 0, NewWidth, NewHeight)
+        End Using
         newGraphics.DrawImage(oldImage, New Rectangle(targetL, targetT, targetW, targetH), 0, 0, oldImage.Width, oldImage.Height, GraphicsUnit.Pixel)
 
         newGraphics.Dispose()
@@ -88,14 +90,19 @@ Public Class ImageFormat
         newGraphics.InterpolationMode = ImageInterpolationMode
         newGraphics.CompositingQuality = ImageCompositingQuality
         newGraphics.SmoothingMode = ImageSmoothingMode
-        newGraphics.FillRectangle(New SolidBrush(bgColor), 0, 0, NewWidth, NewHeight)
+        Using bgBrush As New SolidBrush(bgColor)
+            newGraphics.FillRectangle(bgBrush, 0, 0, NewWidth, NewHeight)
+        End Using
         newGraphics.DrawImage(oldImage, New Rectangle(targetL, targetT, targetW, targetH), 0, 0, oldImage.Width, oldImage.Height, GraphicsUnit.Pixel)
 
         If (isFont) Then
             Dim newfont As New Font("", FontSize)
             ' FontAlpha is passed straight to Color.FromArgb, which throws for values outside 0 to
             ' 255. Unlike WatermarkAlpha, it is not clamped.
-            newGraphics.DrawString(FontString, newfont, New SolidBrush(Color.FromArgb(FontAlpha, FontColor)), FontX, FontY)
+            Using fontBrush As New SolidBrush(Color.FromArgb(FontAlpha, FontColor))
+                newGraphics.DrawString(FontString, newfont, fontBrush, FontX, FontY)
+            End Using
+            newfont.Dispose()
         End If
 
         newGraphics.Dispose()
@@ -135,10 +142,12 @@ Public Class ImageFormat
         newGraphics.InterpolationMode = ImageInterpolationMode
         newGraphics.CompositingQuality = ImageCompositingQuality
         newGraphics.SmoothingMode = ImageSmoothingMode
-        newGraphics.FillRectangle(New SolidBrush(bgColor), 0, 0, NewWidth, NewHeight)
+        Using bgBrush As New SolidBrush(bgColor)
+            newGraphics.FillRectangle(bgBrush, 0, 0, NewWidth, NewHeight)
+        End Using
         newGraphics.DrawImage(oldImage, New Rectangle(targetL, targetT, targetW, targetH), 0, 0, oldImage.Width, oldImage.Height, GraphicsUnit.Pixel)
 
-        GenerateOriginal(newImage, WatermarkPath, WatermarkAlpha, srcX, srcY)
+        GenerateOriginal(newImage, WatermarkPath, WatermarkAlpha, srcX, srcY).Dispose()
 
         ' A WatermarkAlpha outside 0 to 100 falls back to 80, so the opacity factor always stays
         ' between 0 and 1.
@@ -212,7 +221,9 @@ Public Class ImageFormat
         newGraphics.InterpolationMode = ImageInterpolationMode
         newGraphics.CompositingQuality = ImageCompositingQuality
         newGraphics.SmoothingMode = ImageSmoothingMode
-        newGraphics.FillRectangle(New SolidBrush(bgColor), 0, 0, NewWidth, NewHeight)
+        Using bgBrush As New SolidBrush(bgColor)
+            newGraphics.FillRectangle(bgBrush, 0, 0, NewWidth, NewHeight)
+        End Using
         newGraphics.DrawImage(oldImage, New Rectangle(targetL, targetT, targetW, targetH), 0, 0, oldImage.Width, oldImage.Height, GraphicsUnit.Pixel)
 
         If (WatermarkAlpha < 0 Or WatermarkAlpha > 100) Then
@@ -302,7 +313,10 @@ Public Class ImageFormat
         g.DrawImage(oldImage, New Rectangle(0, 0, thumbImage.Width, thumbImage.Height), 0, 0, oldImage.Width, oldImage.Height, GraphicsUnit.Pixel)
 
         Dim newfont As New Font("", FontSize)
-        g.DrawString(FontString, newfont, New SolidBrush(Color.FromArgb(FontAlpha, FontColor)), FontX, FontY)
+        Using fontBrush As New SolidBrush(Color.FromArgb(FontAlpha, FontColor))
+            g.DrawString(FontString, newfont, fontBrush, FontX, FontY)
+        End Using
+        newfont.Dispose()
 
         g.Dispose()
         Return thumbImage

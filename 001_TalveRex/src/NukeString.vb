@@ -334,19 +334,23 @@ Public Class NukeString
         Do While i < DX.Length
             Dim cc As Integer = DX.Length - i
             temp += NukeString.HZ(DX(i))
-            ' 如果中间有零则转为零
-            If static_flag = 0 AndAlso DX(i) = "0"c AndAlso cc <> 5 AndAlso cc <> 1 AndAlso i < DX.Length - 1 Then
+            If DX(i) <> "0"c Then static_flag = 0
+            ' 如果中间有零则转为零：一串零只在其最后一位、下一位不是零时写一个零
+            If static_flag = 0 AndAlso DX(i) = "0"c AndAlso cc <> 9 AndAlso cc <> 5 AndAlso cc <> 1 AndAlso i < DX.Length - 1 Then
                 Dim b_flag As Boolean = True
-                For j As Integer = i + 1 To DX.Length - 1
-                    If DX(j) = "0"c Then
-                        b_flag = False
-                    End If
-                Next
+                If DX(i + 1) = "0"c Then
+                    b_flag = False
+                End If
                 If True = b_flag Then
                     temp += "零"
                     static_flag = 1 ' 标示已经打印零
                 End If
             End If
+
+            If 12 = cc AndAlso DX(i) <> "0"c Then temp += "仟"
+            If 11 = cc AndAlso DX(i) <> "0"c Then temp += "佰"
+            If 10 = cc AndAlso DX(i) <> "0"c Then temp += "拾"
+            If 9 = cc Then temp += "亿"
 
             ' 仟
             If 8 = cc AndAlso DX(i) <> "0"c Then
@@ -361,7 +365,7 @@ Public Class NukeString
                 temp += "拾"
             End If
 
-            If 5 = cc Then
+            If 5 = cc AndAlso (DX.Length < 9 OrElse DX.Substring(DX.Length - 8, 4) <> "0000") Then
                 temp += "万"
             End If
 

@@ -7,10 +7,10 @@ Imports System.Security.Cryptography
 Public Class Security
 
     ''' <summary>
-    ''' 备用密钥
+    ''' 备用密钥，网站可在 appSettings 的 QueryStringKey、PassWordKey 中另设
     ''' </summary>
-    Private _QueryStringKey As String = "12345678"
-    Private _PassWordKey As String = "87654321"
+    Private _QueryStringKey As String = If(System.Web.Configuration.WebConfigurationManager.AppSettings("QueryStringKey"), "12345678")
+    Private _PassWordKey As String = If(System.Web.Configuration.WebConfigurationManager.AppSettings("PassWordKey"), "87654321")
 
     ''' <summary>
     ''' MD5加密
@@ -147,9 +147,9 @@ Public Class Security
     Public Function ValidateString(ByVal EnString As String, ByVal FoString As String, ByVal Mode As Integer) As Boolean
         Select Case Mode
             Case 1
-                If Decrypt(EnString, _QueryStringKey) = FoString.ToString Then Return True Else Return False
+                If DecryptString(EnString, _QueryStringKey) = FoString.ToString Then Return True Else Return False
             Case 2
-                If Decrypt(EnString, _PassWordKey) = FoString.ToString Then Return True Else Return False
+                If DecryptString(EnString, _PassWordKey) = FoString.ToString Then Return True Else Return False
         End Select
     End Function
 

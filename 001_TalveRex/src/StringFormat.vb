@@ -40,8 +40,8 @@ Public Class StringFormat
             TmpStr.Replace("&nbsp;", " ")
             TmpStr.Replace("&quot;", """")
             TmpStr.Replace("&#39;", "'")
-            TmpStr.Replace("</P><P> ", vbLf & vbLf)
-            TmpStr.Replace("<BR> ", vbLf)
+            TmpStr.Replace("</P><P>", vbLf & vbLf)
+            TmpStr.Replace("<BR>", vbLf)
 
             Return TmpStr.ToString()
         Catch ex As Exception
@@ -241,13 +241,15 @@ Public Class StringFormat
             strNew = ""
             For times = 0 To UBound(str_arr) - 1
                 If i Mod 2 <> 0 Then
-                    strNew = strNew & str_arr(times) & """ & str_split(j+1)"
+                    strNew = strNew & str_arr(times) & ChrW(&H201C)
                 Else
-                    strNew = strNew & str_arr(times) & """ & str_split(j+1)"
+                    strNew = strNew & str_arr(times) & ChrW(&H201D)
                 End If
                 i = i + 1
             Next
-            new_str = strNew
+            new_str = strNew & str_arr(UBound(str_arr))
+        Else
+            new_str = str
         End If
 
     End Function
@@ -291,28 +293,28 @@ Public Class StringFormat
         Try
             Dim re As Regex
 
-            re = New Regex("(javascript)")
+            re = New Regex("(javascript)", RegexOptions.IgnoreCase)
             FilterJS = re.Replace(v, "&#106avascript")
 
-            re = New Regex("(jscript:)")
+            re = New Regex("(jscript:)", RegexOptions.IgnoreCase)
             FilterJS = re.Replace(FilterJS, "&#106script:")
 
-            re = New Regex("(js:)")
+            re = New Regex("(js:)", RegexOptions.IgnoreCase)
             FilterJS = re.Replace(FilterJS, "&#106s:")
 
-            re = New Regex("(about:)")
+            re = New Regex("(about:)", RegexOptions.IgnoreCase)
             FilterJS = re.Replace(FilterJS, "about&#58")
 
-            re = New Regex("(file:)")
+            re = New Regex("(file:)", RegexOptions.IgnoreCase)
             FilterJS = re.Replace(FilterJS, "file&#58")
 
-            re = New Regex("(document.cookie)")
+            re = New Regex("(document.cookie)", RegexOptions.IgnoreCase)
             FilterJS = re.Replace(FilterJS, "documents&#46cookie")
 
-            re = New Regex("(vbscript:)")
+            re = New Regex("(vbscript:)", RegexOptions.IgnoreCase)
             FilterJS = re.Replace(FilterJS, "&#118bscript:")
 
-            re = New Regex("(vbs:)")
+            re = New Regex("(vbs:)", RegexOptions.IgnoreCase)
             FilterJS = re.Replace(FilterJS, "&#118bs:")
 
 
@@ -383,7 +385,7 @@ Public Class StringFormat
         HtmlEncodeAndHtmlDecodeJavascrip(Page)
 
         '//Writing the Javascrip -- 下面的javascript将向访问者浏览器写信息
-        Return "<script>document.write(encode('" & str.Replace("'", "\'") & "','encode'));</script>"
+        Return "<script>document.write(encode('" & str.Replace("\", "\\").Replace("'", "\'").Replace("</", "<\/") & "','encode'));</script>"
     End Function
 
 
@@ -414,7 +416,7 @@ Public Class StringFormat
     Public Function UnEscape(ByVal Page As Web.UI.Page, ByVal str As String) As String
         HtmlEncodeAndHtmlDecodeJavascrip(Page)
 
-        Return "<script>" & "encode('" & str.Replace("'", "\'") & "','Decode')</script>"
+        Return "<script>" & "encode('" & str.Replace("\", "\\").Replace("'", "\'").Replace("</", "<\/") & "','Decode')</script>"
     End Function
 
 #End Region
@@ -469,10 +471,10 @@ Public Class StringFormat
 
 
         '//以下是嵌套标签
-        re = New Regex("(\[URL\])(.[^\[]*)(\[\/URL\])") 'a href单一
+        re = New Regex("(\[URL\])([^\[""]+)(\[\/URL\])") 'a href单一
         strContent = re.Replace(strContent, "<A HREF=""$2"" TARGET=_blank>$2</A>")
 
-        re = New Regex("(\[URL=(.[^\[]*)\])(.[^\[]*)(\[\/URL\])") 'a href匹配
+        re = New Regex("(\[URL=([^\[""]+)\])(.[^\[]*)(\[\/URL\])") 'a href匹配
         strContent = re.Replace(strContent, "<A HREF=""$2"" TARGET=_blank>$3</A>")
 
         re = New Regex("(\[EMAIL\])(\S+\@.[^\[]*)(\[\/EMAIL\])") '邮件处理
@@ -491,10 +493,10 @@ Public Class StringFormat
 
         'New simple URL recognize expression
         re = New Regex("([^(http://|http:\\)])((www|cn)[.](\w)+[.]{1,}(net|com|cn|org|cc)(((\/[\~]*|\\[\~]*)(\w)+)|[.](\w)+)*(((([?](\w)+){1}[=]*))*((\w)+){1}([\&](\w)+[\=](\w)+)*)*)") 'url处理
-        strContent = re.Replace(strContent, "<img align=absmiddle src=pic/url.gif border=0><a target=_blank href=http://$2>$2</a>")
+        strContent = re.Replace(strContent, "$1<img align=absmiddle src=pic/url.gif border=0><a target=_blank href=http://$2>$2</a>")
 
-        re = New Regex("([^(=)])((\w)+[@]{1}((\w)+[.]){1,3}(\w)+)")
-        strContent = re.Replace(strContent, "<img align=absmiddle src=pic/url.gif border=0><a target=_blank href=""mailto:$2"">$2</a>")
+        re = New Regex("([^(=):>\w])((\w)+[@]{1}((\w)+[.]){1,3}(\w)+)")
+        strContent = re.Replace(strContent, "$1<img align=absmiddle src=pic/url.gif border=0><a target=_blank href=""mailto:$2"">$2</a>")
 
         re = New Regex("\[em(.[^\[]*)\]") '表情处理
         strContent = re.Replace(strContent, "<img src=" & emotdir & "em$1.gif border=0 align=middle>")
@@ -505,11 +507,11 @@ Public Class StringFormat
         re = New Regex("\[code\](.[^\[]*)\[\/code\]")
         strContent = re.Replace(strContent, "<table width='100%' border='0' cellspacing='0' cellpadding='6' class=tableborder1><td><b>以下内容为程序代码:</b><br>$1</td></table>")
 
-        re = New Regex("\[color=(.[^\[]*)\](.[^\[]*)\[\/color\]")
-        strContent = re.Replace(strContent, "<font color=$1>$2</font>")
+        re = New Regex("\[color=([^\[""]+)\](.[^\[]*)\[\/color\]")
+        strContent = re.Replace(strContent, "<font color=""$1"">$2</font>")
 
-        re = New Regex("\[face=(.[^\[]*)\](.[^\[]*)\[\/face\]")
-        strContent = re.Replace(strContent, "<font face=$1>$2</font>")
+        re = New Regex("\[face=([^\[""]+)\](.[^\[]*)\[\/face\]")
+        strContent = re.Replace(strContent, "<font face=""$1"">$2</font>")
 
         re = New Regex("\[align=(center|left|right)\](.*)\[\/align\]")
         strContent = re.Replace(strContent, "<div align=$1>$2</div>")

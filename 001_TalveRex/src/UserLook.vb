@@ -98,11 +98,11 @@ Public Class UserLook
                 Else
                     Select Case errHandle
                         Case "1"
-                            HttpContext.Current.Response.Write("<Script Language=JavaScript>alert(" & "'" & "                   出现错误！参数 " & arryPara(i) & " 的值中包含非法字符串！" & "\n" & "\n" & "  请不要在参数中出现：;,and,select,update,insert,delete,chr 等非法字符！" & "\n" & "'" & ");window.close();</Script>")
+                            HttpContext.Current.Response.Write("<Script Language=JavaScript>alert(" & "'" & "                   出现错误！参数 " & HttpUtility.JavaScriptStringEncode(arryPara(i)) & " 的值中包含非法字符串！" & "\n" & "\n" & "  请不要在参数中出现：;,and,select,update,insert,delete,chr 等非法字符！" & "\n" & "'" & ");window.close();</Script>")
                         Case "2"
                             HttpContext.Current.Response.Write("<Script Language=JavaScript>location.href='" & strUrl & "'</Script>")
                         Case "3"
-                            HttpContext.Current.Response.Write("<Script Language=JavaScript>alert(" & "'" & "                   出现错误！参数 " & arryPara(i) & "的值中包含非法字符串！" & "\n" & "\n" & "  请不要在参数中出现：;,and,select,update,insert,delete,chr 等非法字符！" & "\n" & "'" & ");location.href='" & strUrl & " ';</Script>")
+                            HttpContext.Current.Response.Write("<Script Language=JavaScript>alert(" & "'" & "                   出现错误！参数 " & HttpUtility.JavaScriptStringEncode(arryPara(i)) & "的值中包含非法字符串！" & "\n" & "\n" & "  请不要在参数中出现：;,and,select,update,insert,delete,chr 等非法字符！" & "\n" & "'" & ");location.href='" & strUrl & " ';</Script>")
                     End Select
                     ''''''防注入1.1.1
                     HttpContext.Current.Response.End()

@@ -19,11 +19,24 @@ Public Class CartTests
         Return back(2, 0) & " " & cart.dd() & " " & cart.CCcart_LineTotal(back, 1) & " " & table.Rows.Count & " " & table.Rows.Find(1)("C_ProductName") & " " & table.Rows.Find(1)("N_Quantity")
     End Function
 
+    Public Shared Function EmptyCart() As String
+        Dim cart As New Cart()
+        Call cart.CartToCookie(New Object(14, 50) {}, "CharonCart")
+        Return HttpContext.Current.Response.Cookies("CharonCart").Value
+    End Function
+
+    Public Shared Function TotalAndRows() As String
+        Dim cart As New Cart()
+        Return cart.dd() & " " & cart.MakeParentTable().Tables(0).Rows.Count
+    End Function
+
     <Fact>
     Public Sub CartGoesThroughTheCookieAndBack()
         Using site As New Site()
             Assert.Equal("0", site.Run("CartTests.WriteCart"))
             Assert.Equal("纸张 38.97 29.97 3 Ink 3", site.Run("CartTests.ReadCart"))
+            Assert.Equal("", site.Run("CartTests.EmptyCart"))
+            Assert.Equal("0 0", site.Run("CartTests.TotalAndRows"))
         End Using
         Assert.Equal(21, CInt(New Cart().CCcart_GrandTotal(16, 8, 2, 5)))
     End Sub

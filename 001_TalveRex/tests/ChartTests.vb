@@ -24,6 +24,8 @@ Public Class ChartTests
         Dim zxt = c.ZXT(lines, 400, 300, 500, 400, 1)
         Assert.Contains("dashstyle='dash'", zxt)
         Assert.Contains("Feb", zxt)
+        Assert.Contains("left:990px;top:300px;width:100px", zxt)
+        Assert.Equal({0, 0, 1, 2}, c.getRandomNum(3, 0, 3).OrderBy(Function(v) v).ToArray())
 
         Dim pie(2, 1) As Object
         pie(1, 0) = "Left" : pie(1, 1) = 1 : pie(2, 0) = "Right" : pie(2, 1) = 3

@@ -14,6 +14,7 @@ Public Class SecurityTests
             Dim encrypted = site.Run("SecurityTests.QueryString")
             Assert.Matches("^[0-9A-Za-z%]+$", encrypted)
             Assert.Equal("id=5&name=中文", site.Run("SecurityTests.QueryString", "?q=" & encrypted))
+            Assert.Equal("id=5&name=中文", New Security().DecryptString(Uri.UnescapeDataString(encrypted), "abcdefgh"))
         End Using
     End Sub
 
@@ -28,8 +29,8 @@ Public Class SecurityTests
         Assert.Equal("中文abc", s.Decrypt(hex, "12345678"))
         Assert.Equal("中文abc", s.DecryptString(s.EncryptString("中文abc", "12345678"), "12345678"))
         Assert.Equal("pw", s.DecryptPassWord(s.EncryptPassWord("pw")))
-        Assert.True(s.ValidateString(s.Encrypt("abc", "87654321"), "abc", 2))
-        Assert.False(s.ValidateString(s.Encrypt("abc", "87654321"), "abd", 2))
+        Assert.True(s.ValidateString(s.EncryptPassWord("abc"), "abc", 2))
+        Assert.False(s.ValidateString(s.EncryptPassWord("abc"), "abd", 2))
     End Sub
 
     <Fact>

@@ -27,6 +27,8 @@ Public Class StringTests
         Assert.True(NukeString.IsDateTimeShort("2024-03-05") And NukeString.IsDecimal("1.5") And NukeString.IsEmail("a@b.com") And NukeString.IsGUID(Guid.NewGuid().ToString()) And NukeString.IsNumber("123"))
         Assert.False(NukeString.IsNumber("12a") Or NukeString.IsEmail("a@") Or NukeString.IsGUID("x"))
         Assert.Equal("壹仟贰佰叁拾肆元伍角陆分", NukeString.Money2RMB(1234.56))
+        Assert.Equal("壹仟零伍拾元|壹万零壹佰零壹元|壹佰万零壹佰元", NukeString.Money2RMB(1050) & "|" & NukeString.Money2RMB(10101) & "|" & NukeString.Money2RMB(1000100))
+        Assert.Equal("壹亿贰仟叁佰肆拾伍万陆仟柒佰捌拾玖元|壹亿零壹元", NukeString.Money2RMB(123456789) & "|" & NukeString.Money2RMB(100000001))
         Assert.Equal("二○二四", NukeString.Number2ChineseUpper(2024))
     End Sub
 
@@ -35,6 +37,7 @@ Public Class StringTests
         Dim f As New StringFormat()
         Assert.Equal("&lt;a&nbsp;b&gt;<BR>c", f.HTMLEncode("<a b>" & vbCrLf & "c"))
         Assert.Equal("<a>", f.HTMLDecode("&lt;a&gt;"))
+        Assert.Equal("a b" & vbLf & "c" & vbLf & vbLf & "d", f.HTMLDecode(f.HTMLEncode("a b" & vbLf & "c" & vbLf & vbLf & "d")))
         Assert.Equal(7, f.strLength("中文abc"))
         Assert.Equal("中文…", f.LeftTrue("中文abc", 3, True))
         Assert.True(f.FoundInArr("a,b,c", "b", ","))
@@ -48,15 +51,23 @@ Public Class StringTests
         Assert.True(f.isChinese("中文"))
         Assert.False(f.isChinese("中a"))
         Assert.False(f.isChinese(""))
-        Assert.Equal("a"" & str_split(j+1)", f.new_str("a""b"))
+        Assert.Equal("a" & ChrW(&H201C) & "b" & ChrW(&H201D) & "c", f.new_str("a""b""c"))
+        Assert.Equal("abc", f.new_str("abc"))
         Assert.Equal(New Object() {"a@b.com", "c@d.cn"}, f.GetMailListFromStrStream("x a@b.com y c@d.cn a@b.com").ToArray().Take(2).ToArray())
         Dim list As New ArrayList() From {"a", "b", "a"}
         Assert.Equal(New Object() {"a", "b"}, f.GetNotRepeat(list).ToArray())
         Assert.Equal("<a href=&#106avascript:x>", f.FilterJS("<a href=javascript:x>"))
+        Assert.Equal("<a href=&#106avascript:x>", f.FilterJS("<a href=JavaScript:x>"))
         Assert.Equal(" x y", f.nohtml("<b>x</b>y"))
         Assert.Contains("String.fromCharCode(97,64,98,46,99,111,109)", f.CloakText("a@b.com"))
         Assert.StartsWith("<b>x</b>", f.UBBCode("[b]x[/b][url]http://a[/url]"))
         Assert.Contains("<a target=_blank href=http://a>http://a</a>", f.UBBCode("[url]http://a[/url]"))
+        Assert.Equal("<font color=""red"">x</font><font face=""Times New Roman"">y</font>[URL=say ""hi""]t[/URL]", f.UBBCode("[color=red]x[/color][face=Times New Roman]y[/face][URL=say ""hi""]t[/URL]"))
+        Assert.Equal("see <img align=absmiddle src=pic/url.gif border=0><a target=_blank href=http://www.abc.com>www.abc.com</a>", f.UBBCode("see www.abc.com"))
+        Assert.Equal("mail <img align=absmiddle src=pic/url.gif border=0><a target=_blank href=""mailto:a@b.com"">a@b.com</a>", f.UBBCode("mail a@b.com"))
+        Assert.Equal("<img align=absmiddle src=images/email1.gif><A HREF=""mailto:a@b.com"">a@b.com</A>", f.UBBCode("[EMAIL]a@b.com[/EMAIL]"))
+        Assert.Equal("<script>document.write(encode('C:\\new it\'s <\/b>','encode'));</script>", f.Escape(New Web.UI.Page(), "C:\new it's </b>"))
+        Assert.Equal("<script>encode('C:\\new','Decode')</script>", f.UnEscape(New Web.UI.Page(), "C:\new"))
     End Sub
 
     <Fact>

@@ -44,6 +44,7 @@ Public Class UploadTests
             Assert.Matches("^[0-9a-f-]{36}\.png 400x200 150x75 1$", saved)
             Assert.Equal("文件为空，请您选择上传的图片文件！", site.Upload("UploadTests.Picture.page", "", "application/octet-stream", New Byte() {}))
             Assert.Equal("文件格式不合法，请选取有效的图片文件！text/plain", site.Upload("UploadTests.Picture.page", "a.png", "text/plain", Png(10, 10)))
+            Assert.Equal("文件格式不合法，请选取有效的图片文件！image/png", site.Upload("UploadTests.Picture.page", "a.txt", "image/png", Png(10, 10)))
             Assert.StartsWith("上传的图片文件太大", site.Upload("UploadTests.Picture.page", "big.png", "image/png", New Byte(20000) {}))
         End Using
     End Sub

@@ -89,6 +89,7 @@ Public Class UserTests
             Dim refused = site.Run("UserTests.Injection", "?id=5&name=1%20and%201=1")
             Assert.Contains("参数 name的值中包含非法字符串", refused)
             Assert.Contains("location.href='LoginOut.aspx '", refused)
+            Assert.Contains("参数 x\u0027y的值中包含非法字符串", site.Run("UserTests.Injection", "?x'y=select"))
         End Using
     End Sub
 
