@@ -261,7 +261,7 @@ Public Class NukeString
     End Function
 
     Public Shared Function IsNumber(ByVal obj) As Boolean
-        Return Regex.Match(obj.ToString, "^[-+]?\d*$", RegexOptions.IgnoreCase).Success
+        Return Regex.Match(obj.ToString, "^[-+]?\d+$", RegexOptions.IgnoreCase).Success
     End Function
 
     '金额转换小写=》大写

@@ -25,7 +25,7 @@ Public Class StringTests
         Assert.Equal("中文字符...", NukeString.GetSubStringLength("中文字符串测试", 4))
         Assert.Equal("&lt;a&gt; &amp; &quot;b&quot;", NukeString.HTMLEncode("<a> & ""b"""))
         Assert.True(NukeString.IsDateTimeShort("2024-03-05") And NukeString.IsDecimal("1.5") And NukeString.IsEmail("a@b.com") And NukeString.IsGUID(Guid.NewGuid().ToString()) And NukeString.IsNumber("123"))
-        Assert.False(NukeString.IsNumber("12a") Or NukeString.IsEmail("a@") Or NukeString.IsGUID("x"))
+        Assert.False(NukeString.IsNumber("12a") Or NukeString.IsNumber("") Or NukeString.IsEmail("a@") Or NukeString.IsGUID("x"))
         Assert.Equal("壹仟贰佰叁拾肆元伍角陆分", NukeString.Money2RMB(1234.56))
         Assert.Equal("壹仟零伍拾元|壹万零壹佰零壹元|壹佰万零壹佰元", NukeString.Money2RMB(1050) & "|" & NukeString.Money2RMB(10101) & "|" & NukeString.Money2RMB(1000100))
         Assert.Equal("壹亿贰仟叁佰肆拾伍万陆仟柒佰捌拾玖元|壹亿零壹元", NukeString.Money2RMB(123456789) & "|" & NukeString.Money2RMB(100000001))

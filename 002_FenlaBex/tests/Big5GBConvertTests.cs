@@ -14,6 +14,7 @@ public class Big5GBConvertTests
         File.WriteAllBytes(Path.Combine(dir, "big5.txt"), big5);
         Big5GBConvert.Big52GB(dir + "\\big5.txt", dir + "\\out\\gb.txt");
         Assert.Equal("一個人在大學裡讀書，你好。", Encoding.GetEncoding(936).GetString(File.ReadAllBytes(Path.Combine(dir, "out", "gb.txt"))));
+        File.WriteAllBytes(Path.Combine(dir, "back.txt"), new byte[100]);
         Big5GBConvert.GB2Big5(dir + "\\out\\gb.txt", dir + "\\back.txt");
         Assert.Equal(big5, File.ReadAllBytes(Path.Combine(dir, "back.txt")));
     }

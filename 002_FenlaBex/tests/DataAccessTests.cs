@@ -41,6 +41,7 @@ public class DataAccessTests
 
         DataAccess.ExecuteSqlWithTransaction("INSERT INTO Account VALUES ('c', 30); INSERT INTO NoSuchTable VALUES (1)");
         Assert.Equal(2, DataAccess.ExecuteScalar("SELECT COUNT(*) FROM Account"));
+        Assert.Contains("NoSuchTable", Database.ErrorLog());
     }
 
     [Fact]

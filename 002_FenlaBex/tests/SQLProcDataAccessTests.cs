@@ -70,6 +70,9 @@ public class SQLProcDataAccessTests
         lines.Rows.Add(null, -1, "pen");
         lines.Rows.Add(null, -1, "ink");
 
+        ds.Tables[0].TableName = "NoOrders";
+        Assert.Equal(-1, access.InsertRelationDataSet(ds));
+        ds.Tables[0].TableName = "Orders";
         Assert.Equal(1, access.InsertRelationDataSet(ds));
         Assert.Equal("1,pen;1,ink;", Rows("SELECT orderid, item FROM OrderLine WHERE orderid > 0 ORDER BY id"));
     }
@@ -83,6 +86,7 @@ public class SQLProcDataAccessTests
         DataSet ds = Goods("Car");
         Assert.True(access.GetDataSet(ds));
         Assert.Equal("e,d,c,b", Names(ds));
+        Assert.Equal("price > 1 order by id desc", access.WhereParam);
 
         DataAccess.ExecuteSql(@"CREATE PROCEDURE GetPagingRecord @ordertype bit, @pageindex int, @pagesize int, @keyfield varchar(100),
             @strwhere varchar(4000), @tablename varchar(100), @fieldlist varchar(4000), @orderfield varchar(100)
@@ -99,6 +103,7 @@ public class SQLProcDataAccessTests
         Assert.True(access.GetPageDataSet(ds, 3, 2, out count));
         Assert.Equal("b", Names(ds));
         Assert.Equal(4, count);
+        Assert.Equal("price > 1 order by price desc", access.WhereParam);
     }
 
     [Fact]
@@ -115,6 +120,10 @@ public class SQLProcDataAccessTests
         missing.Tables[0].Rows.Add(null, "car", 1m);
         Assert.False(access.InsertObjectData(missing));
         Assert.Contains("MissingCar", Database.ErrorLog());
+        missing.AcceptChanges();
+        missing.Tables[0].Rows[0]["price"] = 2m;
+        Assert.False(access.UpdateObjectData(missing));
+        Assert.True(access.ExecuteSqlNoneReturn("INSERT INTO Pen (name, price) VALUES ('red', 3)"));
     }
 
     private static string Names(DataSet ds)

@@ -17,6 +17,8 @@ public class ScriptTests
         Assert.Contains("name=\"Mail\" id=\"Mail\" dataType=\"Email\" require=\"true\" msg=\"邮件地址不对\" onkeypress=\"return handleEnter(this, event);\"", Html);
         Assert.Contains("dataType=\"Range\" require=\"false\" msg=\"年龄不对\" operator=\"GreaterThan\" min=\"1\" max=\"120\"", Html);
         Assert.Contains("Validator v1.05", Html);
+        Assert.Contains("Date : \"this.IsDate(value, getAttribute('format'))\"", Html);
+        Assert.Contains("year =  (m[2] && m[2].length == 4) ? m[2]", Html);
         Assert.Contains("value=\"Save\" onclick=\"return Validator.Validate(document.getElementById(&#39;Form1&#39;),3);\" id=\"Save\" onkeypress=\"return handleEnter(this, event);\"", Html);
         Assert.Contains("name=\"Go\" id=\"Go\" onClick=\"return Validator.Validate(document.getElementById(&#39;Form2&#39;),2);\"", Html);
         Assert.Contains("function handleEnter (field, event)", Html);

@@ -13,7 +13,7 @@ namespace FenlaBex
 		{
 			get
 			{
-				return "";
+				return _WhereParam;
 			}
 			set
 			{

@@ -75,10 +75,10 @@ namespace FenlaBex
 		public static void Big52GB(string source,string target)
 		{
 			Exception exception = null;
-			// The target's folder chain must exist before File.OpenWrite.
+			// The target's folder chain must exist before File.Create.
 			CheckDirectory(target);
             FileStream fsBig5 = File.OpenRead(source);
-			FileStream fsGB = File.OpenWrite(target);
+			FileStream fsGB = File.Create(target);
 			
 			try
 			{
@@ -215,7 +215,7 @@ namespace FenlaBex
 			Exception exception = null;
             CheckDirectory(target);
 			FileStream fsGB2312 = File.OpenRead(source);
-			FileStream fsBIG5 = File.OpenWrite(target);
+			FileStream fsBIG5 = File.Create(target);
 			
 			try
 			{

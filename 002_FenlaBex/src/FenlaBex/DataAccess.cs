@@ -261,9 +261,11 @@ namespace FenlaBex
 					comm.ExecuteNonQuery();
 					tran.Commit();
 				}
-				catch
+				catch(SqlException Err)
 				{
 					tran.Rollback();
+					ErrorLog err = new ErrorLog();
+					err.SaveDataAccessError(Err);
 				}
 				finally
 				{
@@ -299,11 +301,11 @@ namespace FenlaBex
 			{
 				throw new SqlNullException();
 			}
+			// The connection is not disposed here. Its lifetime is tied to the returned reader, and
+			// a failure closes it.
+			SqlConnection conn = new SqlConnection(connectionString);
 			try
 			{
-				// The connection is not disposed here. Its lifetime is tied to the returned
-				// reader.
-				SqlConnection conn = new SqlConnection(connectionString);
 				SqlCommand comm = new SqlCommand();
 				comm.Connection = conn;
 				comm.CommandText = sqlstr;			
@@ -323,6 +325,7 @@ namespace FenlaBex
 			catch(SqlException ex)
 			{
 				_dataReader = null;
+				conn.Close();
 				// A SqlException from opening or executing is rethrown here, unlike the other
 				// helpers.
 				throw ex;

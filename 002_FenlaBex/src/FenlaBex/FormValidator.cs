@@ -91,7 +91,7 @@ namespace FenlaBex
             s.Append("\tFilter : \"this.DoFilter(value, getAttribute('accept'))\",\n");
             s.Append("\tLimit : \"this.limit(value.length,getAttribute('min'),  getAttribute('max'))\",\n");
             s.Append("\tLimitB : \"this.limit(this.LenB(value), getAttribute('min'), getAttribute('max'))\",\n");
-            s.Append("\tDate : \"this.IsDate(value, getAttribute('min'), getAttribute('format'))\",\n");
+            s.Append("\tDate : \"this.IsDate(value, getAttribute('format'))\",\n");
             // The other field is found by the name given in the "to" attribute, and the first
             // element with that name is used.
             s.Append("\tRepeat : \"value == document.getElementsByName(getAttribute('to'))[0].value\",\n");
@@ -324,15 +324,16 @@ namespace FenlaBex
             s.Append("\t\t\t\tday = m[6];\n");
             s.Append("\t\t\t\tmonth = m[5]*1;\n");
             // A two-digit year goes through GetFullYear: below 30 it falls in the 2000s, otherwise
-            // in the 1900s. So "05" gives 2005 and "85" gives 1985.
-            s.Append("\t\t\t\tyear =  (m[2].length == 4) ? m[2] : GetFullYear(parseInt(m[3], 10));\n");
+            // in the 1900s. So "05" gives 2005 and "85" gives 1985. A group that did not match is
+            // undefined in current browsers, so it is tested before its length is read.
+            s.Append("\t\t\t\tyear =  (m[2] && m[2].length == 4) ? m[2] : GetFullYear(parseInt(m[3], 10));\n");
             s.Append("\t\t\t\tbreak;\n");
             s.Append("\t\t\tcase \"dmy\" :\n");
             s.Append("\t\t\t\tm = op.match(new RegExp(\"^(\\\\d{1,2})([-./])(\\\\d{1,2})\\\\2((\\\\d{4})|(\\\\d{2}))$\"));\n");
             s.Append("\t\t\t\tif(m == null ) return false;\n");
             s.Append("\t\t\t\tday = m[1];\n");
             s.Append("\t\t\t\tmonth = m[3]*1;\n");
-            s.Append("\t\t\t\tyear = (m[5].length == 4) ? m[5] : GetFullYear(parseInt(m[6], 10));\n");
+            s.Append("\t\t\t\tyear = (m[5] && m[5].length == 4) ? m[5] : GetFullYear(parseInt(m[6], 10));\n");
             s.Append("\t\t\t\tbreak;\n");
             // Formats other than "ymd" and "dmy" leave month undefined, and the parseInt check
             // below then returns false, so such a format rejects every value.
@@ -1962,7 +1963,7 @@ namespace FenlaBex
         /// <param name="Button">List</param>
         public void Ctrl_Enter(Page Page, TextBox TextBox, Button Button)
         {
-            // The script is registered once under "Ctrl_Enter" with the first button's ClientID
+            // The script is registered once under "Ctrl_Enter" with the first button's UniqueID
             // built in. Every TextBox wired this way on a page therefore posts back through that
             // first button.
             TextBox.Attributes.Add("onKeyDown", "ctlent()");
@@ -1975,7 +1976,7 @@ namespace FenlaBex
             // key passes through untouched.
             sb.Append("\tif(event.ctrlKey && event.keyCode == 13)\n");
             sb.Append("\t{\t\n");
-            sb.Append("\t\t__doPostBack('" + Button.ClientID + "','')\n");
+            sb.Append("\t\t__doPostBack('" + Button.UniqueID + "','')\n");
             sb.Append("\t}\t\t\n");
             sb.Append("}\n");
             sb.Append("</script>\n");

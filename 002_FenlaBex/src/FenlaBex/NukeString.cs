@@ -308,8 +308,7 @@ namespace FenlaBex
         /// <param name="obj">需要判断的对象</param>
 		public static bool IsNumber(object obj)
 		{
-			// The empty string and a lone sign also match.
-			return Regex.Match(obj.ToString(),@"^[-+]?\d*$",RegexOptions.IgnoreCase).Success;
+			return Regex.Match(obj.ToString(),@"^[-+]?\d+$",RegexOptions.IgnoreCase).Success;
 		}
 
         /// <summary>
@@ -392,34 +391,45 @@ namespace FenlaBex
                 char c;
                 for (int x = 0; x < DX.Length; x++)
                 {
-                    // y is the digit's place counted from the right, 1 being units. Only places 1
-                    // to 8 get unit words, and 万 and 元 are written even after a zero.
+                    // y is the digit's place counted from the right, 1 being units. Places 1 to 12
+                    // get unit words; 亿 and 元 are written even after a zero, and 万 unless its
+                    // four places are all zero.
                     y = DX.Length - x;
                     c = DX[x];
                     ret = ret + HZ(c);
+                    if (DX[x] != '0')
+                        i = 0;
                     // A zero digit writes nothing, since HZ returns empty for '0'. One "零" is
-                    // added at most once: at a zero not in position 5 or 1 and not last, and only
-                    // when no later digit is zero. Example: "1005" gives 壹仟零伍元.
-                    if (i == 0 && DX[x] == '0' && y != 5 && y != 1 && x < DX.Length - 1)
+                    // added for each run of zeros: at its last zero, when that is not in position
+                    // 9, 5 or 1 and the next digit is not zero. Example: "10105" gives 壹万零壹佰零伍元.
+                    if (i == 0 && DX[x] == '0' && y != 9 && y != 5 && y != 1 && x < DX.Length - 1)
                     {
                         int j;
                         bool Bz = true;
-                        for (j = x + 1; j < DX.Length; j++)
-                            if (DX[j] == '0')
-                                Bz = false;
+                        j = x + 1;
+                        if (DX[j] == '0')
+                            Bz = false;
                         if (Bz)
                         {
                             ret = ret + "零";
                             i = 1;
                         }
                     }
+                    if (y == 12 && DX[x] != '0')
+                        ret = ret + "仟";
+                    if (y == 11 && DX[x] != '0')
+                        ret = ret + "佰";
+                    if (y == 10 && DX[x] != '0')
+                        ret = ret + "拾";
+                    if (y == 9)
+                        ret = ret + "亿";
                     if (y == 8 && DX[x] != '0')
                         ret = ret + "仟";
                     if (y == 7 && DX[x] != '0')
                         ret = ret + "佰";
                     if (y == 6 && DX[x] != '0')
                         ret = ret + "拾";
-                    if (y == 5)
+                    if (y == 5 && (DX.Length < 9 || DX.Substring(DX.Length - 8, 4) != "0000"))
                         ret = ret + "万";
                     if (y == 4 && DX[x] != '0')
                         ret = ret + "仟";

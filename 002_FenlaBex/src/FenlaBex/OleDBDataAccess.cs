@@ -165,18 +165,15 @@ namespace FenlaBex
 					WriteLog.WriteErrLog(e.ToString());
 					return false;
 				}
-				foreach(DataTable myTable in myDataSet.Tables)
-				{
-
-					dsAdapter.UpdateCommand= GetUpdateByIdCommand(myTable);
-					dsAdapter.UpdateCommand.Transaction = dsTransaction;
-					dsAdapter.Update(myDataSet,myTable.TableName);
-					
-
-				}
 				
 				try
 				{
+					foreach(DataTable myTable in myDataSet.Tables)
+					{
+						dsAdapter.UpdateCommand= GetUpdateByIdCommand(myTable);
+						dsAdapter.UpdateCommand.Transaction = dsTransaction;
+						dsAdapter.Update(myDataSet,myTable.TableName);
+					}
 					dsTransaction.Commit();
 				}
 				catch(Exception e)
@@ -357,6 +354,7 @@ namespace FenlaBex
 					dsAdapter.RowUpdated += new System.Data.OleDb.OleDbRowUpdatedEventHandler(OnRowUpdated);
 					TableName = myDataSet.Relations[0].ParentTable.TableName;
 					dsAdapter.Update(myDataSet,TableName);
+					dsAdapter.RowUpdated -= new System.Data.OleDb.OleDbRowUpdatedEventHandler(OnRowUpdated);
 
 
 					DataTable dtChild = myDataSet.Relations[0].ChildTable;
@@ -377,6 +375,7 @@ namespace FenlaBex
 				}
 				finally
 				{
+					dsAdapter.RowUpdated -= new System.Data.OleDb.OleDbRowUpdatedEventHandler(OnRowUpdated);
 					dbConnection.Close();
 				}
 				myDataSet.AcceptChanges();
@@ -582,6 +581,8 @@ namespace FenlaBex
 			string strWhere = " WHERE ";
 			string strNotIn = " not in (select top " + (intPageIndex-1)*intPageNum +" ";
 			string strOrderBy = "";
+			// The order clause is taken off this call's copy; WhereParam keeps it for the next call.
+			string strCondition = this.strCondition;
 			int intOrderByPos =  strCondition.IndexOf("order by");
 			if (intOrderByPos !=- 1)
 			{
@@ -620,7 +621,7 @@ namespace FenlaBex
 								strWhere = strWhere  +  strCondition + strOrderBy;
 							else
 							{
-								strWhere = strWhere + "(" + myColumn.ColumnName + strNotIn + myColumn.ColumnName + " from " + myTable.TableName + " where "+strCondition+" "+strOrderBy+")) and "+strCondition+strOrderBy;
+								strWhere = strWhere + "(" + myColumn.ColumnName + strNotIn + myColumn.ColumnName + " from " + myTable.TableName + " where ("+strCondition+") "+strOrderBy+")) and ("+strCondition+")"+strOrderBy;
 
 							}
 						}
@@ -706,6 +707,8 @@ namespace FenlaBex
 			string strSelectTable = " SELECT ";
 			string strWhere = "";
 			string strOrderBy = "";
+			// The order clause is taken off this call's copy; WhereParam keeps it for the next call.
+			string strCondition = this.strCondition;
 			int intOrderByPos =  strCondition.IndexOf("order by");
 			if (intOrderByPos !=- 1)
 			{

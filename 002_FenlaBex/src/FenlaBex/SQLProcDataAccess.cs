@@ -181,15 +181,14 @@ namespace FenlaBex
 					return false;
 				}
 
-				foreach(DataTable dt in myDataSet.Tables)
-				{
-					dsAdapter.UpdateCommand = GetUpdateByIdCommand(dt);
-					dsAdapter.UpdateCommand.Transaction = dsTransaction;
-					dsAdapter.Update(myDataSet,dt.TableName);
-				}
-
 				try
 				{
+					foreach(DataTable dt in myDataSet.Tables)
+					{
+						dsAdapter.UpdateCommand = GetUpdateByIdCommand(dt);
+						dsAdapter.UpdateCommand.Transaction = dsTransaction;
+						dsAdapter.Update(myDataSet,dt.TableName);
+					}
 					dsTransaction.Commit();
 				}
 				catch(Exception ex)
@@ -381,6 +380,7 @@ namespace FenlaBex
 					}
 					finally
 					{
+						dsAdapter.RowUpdated -= new SqlRowUpdatedEventHandler ( OnRowUpdated );
 						dbConnection.Close();
 					}
 					myDataSet.AcceptChanges();
@@ -662,6 +662,8 @@ namespace FenlaBex
 			string strFieldList = "";
 			string strOrderField = "";
 			bool bolOrderType = false;
+			// The order clause is taken off this call's copy; WhereParam keeps it for the next call.
+			string strCondition = this.strCondition;
 
 			int intc = strCondition.IndexOf("order by");
 
@@ -780,6 +782,8 @@ namespace FenlaBex
 			string strSql		=	" SELECT "; 
 			string strWhere     = "";
 			string strOrderBy = "";
+			// The order clause is taken off this call's copy; WhereParam keeps it for the next call.
+			string strCondition = this.strCondition;
 
 			int intc = strCondition.IndexOf("order by");
 

@@ -218,13 +218,13 @@ namespace FenlaBex.Watermark
         public Image WatermarkImage
         {
             // Opens the file on every read, so a missing or unreadable path fails here rather than
-            // when the path is set.
+            // when the path is set. The caller owns the image and disposes it.
             get { return Image.FromFile(_imageProperty.ImagePath); }
         }
 
         protected override Size WatermarkSize
         {
-            get { return WatermarkImage.Size; }
+            get { using (Image image = WatermarkImage) return image.Size; }
         }
 
         public ImageWatermark()

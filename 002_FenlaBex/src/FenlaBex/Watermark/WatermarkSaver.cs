@@ -146,7 +146,7 @@ namespace FenlaBex.Watermark
 				// Substring throws.
 				int pos = sourceName.LastIndexOf(".");
 				String ext = sourceName.Substring(pos);
-				return sourceName.Replace(ext,_fileNameSuffix+ext);
+				return sourceName.Substring(0,pos)+_fileNameSuffix+ext;
 			}
 			else if(_saveMode==SaveModes.NewFolder)
 			{

@@ -75,6 +75,8 @@ namespace FenlaBex.Watermark
 					_graphics.SmoothingMode = item.ImageProperty.SmoothingMode;
 					DrawImage(item);
 
+					if(_sourceImage != _bmImage)
+						_sourceImage.Dispose(); // 上一个副本已画进 temp
 					_sourceImage= temp; // 基于上一次绘制水印后的image继续画下一个水印，绘制完成后的bitmap作为源继续开始绘制。
 				}
 			}
@@ -121,7 +123,9 @@ namespace FenlaBex.Watermark
 							
 				// Only the top-left r.Width by r.Height pixels of the watermark picture are taken.
 				// They are drawn unscaled at the position's integer coordinates.
-				_graphics.DrawImage(watermark.WatermarkImage,new Rectangle((int)r.X,(int)r.Y,(int)r.Width,(int)r.Height),0,0,r.Width,r.Height,GraphicsUnit.Pixel,attr);
+				using(Image image = watermark.WatermarkImage)
+					_graphics.DrawImage(image,new Rectangle((int)r.X,(int)r.Y,(int)r.Width,(int)r.Height),0,0,r.Width,r.Height,GraphicsUnit.Pixel,attr);
+				attr.Dispose();
 			}
 		}
 		
@@ -164,16 +168,19 @@ namespace FenlaBex.Watermark
 				iTransparency= (int)((double)watermark.TextProperty.TextTransparency*0.01*255);				
 				solidBrush = new SolidBrush(Color.FromArgb(iTransparency, watermark.TextProperty.TextColor));
 				
-				_graphics.DrawString(watermark.TextProperty.Text,watermark.TextProperty.TextFont,solidBrush,r.X,r.Y,strFormat);
 				if(watermark.TextProperty.Shadowed)
 				{
 					iTransparency= (int)((double)watermark.TextProperty.ShadowTransparency*0.01*255);					
 					shadowBrush = new SolidBrush(Color.FromArgb(iTransparency, watermark.TextProperty.ShadowColor));
 					
-					// The shadow is offset by ShadowOffset pixels on both axes. It is drawn after
-					// the main text with its own alpha.
+					// The shadow is offset by ShadowOffset pixels on both axes. It is drawn before
+					// the main text, behind it, with its own alpha.
 					_graphics.DrawString(watermark.TextProperty.Text,watermark.TextProperty.TextFont,shadowBrush,r.X + watermark.TextProperty.ShadowOffset,r.Y + watermark.TextProperty.ShadowOffset,strFormat);
+					shadowBrush.Dispose();
 				}
+				_graphics.DrawString(watermark.TextProperty.Text,watermark.TextProperty.TextFont,solidBrush,r.X,r.Y,strFormat);
+				solidBrush.Dispose();
+				strFormat.Dispose();
 			}
 		}
 
@@ -219,6 +226,9 @@ namespace FenlaBex.Watermark
 			// that result, so picture watermarks always end up on top of text ones.
 			DrawText();
 			DrawImage();
+			_graphics.Dispose();
+			if(_sourceImage != _bmImage)
+				_bmImage.Dispose();
 						
 			return _sourceImage;
 		}

@@ -312,9 +312,9 @@ column_name = '{1}'
 ";
             DbHelper dbHelper = new DbHelper();
 
-            // The scalar is the first column selected, so the value returned comes from table_name
-            // in this query.
-            object x = dbHelper.ExecuteScalar(string.Format(strSql, QuoteValue(tableName),QuoteValue(fieldName)));
+            // The comment is read from the comments column of the first row.
+            DataTable dt = dbHelper.ExecuteDataTable(string.Format(strSql, QuoteValue(tableName),QuoteValue(fieldName)));
+            object x = dt.Rows.Count > 0 ? dt.Rows[0]["comments"] : null;
             if ((x != System.DBNull.Value) && (x != null))
             {
                 return x.ToString();
