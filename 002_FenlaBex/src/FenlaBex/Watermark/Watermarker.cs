@@ -68,8 +68,9 @@ namespace FenlaBex.Watermark
 					// the drawn watermark differently from the canvas.
 					if(_sourceImage.HorizontalResolution > 0 && _sourceImage.VerticalResolution > 0)
 						temp.SetResolution(_sourceImage.HorizontalResolution,_sourceImage.VerticalResolution);
-					// This replaces the shared graphics, so it must run after DrawText has
-					// finished with the canvas.
+					// This releases and replaces the shared graphics, so it must run after DrawText
+					// has finished with the canvas.
+					_graphics.Dispose();
 					_graphics = Graphics.FromImage(temp);
 					_graphics.CompositingMode = item.ImageProperty.CompositingMode;
 					_graphics.SmoothingMode = item.ImageProperty.SmoothingMode;
