@@ -24,34 +24,21 @@ Public Class Cart
             Return 0
         End If
         Dim total As Decimal
-        Dim arraycount , i ,  j , k As Integer
         total = 0
-        arraycount = 0
-        i = 0
-        j = 0
-        k = 0
-        Dim nohave As Boolean
         Dim intI As Integer
-        nohave = False
         For intI = 0 To UBound(arr, 2)
-            If arr(0, intI) <> "" Then
-                nohave = True
-                total = (total + arr(1, intI) * (arr(3, intI)))
-                arraycount = arraycount + 1
+            If arr(CC_ProductID, intI) <> "" Then
+                total = (total + arr(CC_Quantity, intI) * (arr(CC_Price, intI)))
             End If
         Next
         Return total
     End Function
 
     Public Function CCcart_LineTotal(ByVal CCcart,ByVal i) '得到每一种商品的总金额和数量
-		Dim temp
-		temp=CCcart(1, i) * CCcart(3, i)
-        CCcart_LineTotal = temp
+        CCcart_LineTotal = CCcart(CC_Quantity, i) * CCcart(CC_Price, i)
 	End Function 
 	Public Function CCcart_GrandTotal(ByVal CCcart_SubTotal,ByVal CCcart_Shipping,ByVal CCcart_SalesTax,ByVal CCcart_Discount) '得到总金额
-	Dim GrandTotal 
-		GrandTotal= CCcart_SubTotal + CCcart_Shipping + CCcart_SalesTax - CCcart_Discount
-		CCcart_GrandTotal = GrandTotal 
+		CCcart_GrandTotal = CCcart_SubTotal + CCcart_Shipping + CCcart_SalesTax - CCcart_Discount
 	End Function
 	
     Public Function CartToCookie(ByVal CCcart,ByVal cookiename) As String '把数组变成串，转化成cookie

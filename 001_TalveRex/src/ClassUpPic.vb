@@ -12,10 +12,9 @@ Public Class ClassUpPic
     Dim vNewPicName As String   '上传的新的文件
     Dim vTmpPicName As String  'ico png 过高的图片 缩小图片要先得转换成别的格式的图片
 
-    Private PicMin, PicMax, vPicMax As Image
+    Private PicMin, PicMax As Image
     Private PicFormat As ImageFormat
     Private MinHeight, MinWidth As Decimal
-    Private Myfile As File
 
 
     Public Enum PicType
@@ -30,7 +29,7 @@ Public Class ClassUpPic
             Case PicType.Face
                 vUpPicPath = "upload/images/Face"
                 vSmallPicSize = 150
-                vNewPicName = CType(HttpContext.Current.Session("MemberID") & "." & GetRightByChar(vPicFile.PostedFile.FileName, "."), String)   '上传的新的文件
+                vNewPicName = HttpContext.Current.Session("MemberID") & "." & GetRightByChar(vPicFile.PostedFile.FileName, ".")   '上传的新的文件
             Case PicType.Photo
                 vUpPicPath = "upload/images/Photo"
                 vSmallPicSize = 150
@@ -66,9 +65,8 @@ Public Class ClassUpPic
         If Not (PicMax.RawFormat.Equals(Imaging.ImageFormat.Gif) Or PicMax.RawFormat.Equals(Imaging.ImageFormat.Png)) _
             AndAlso (PicMax.Height > vSmallPicSize Or PicMax.Width > vSmallPicSize) Then
             vTmpPicName = System.Guid.NewGuid.ToString & ".png"
-            vPicMax = PicMax
             PicMax.Save(HttpContext.Current.Server.MapPath(vUpPicPath & "/max/") & vTmpPicName, Imaging.ImageFormat.Png)
-            vPicMax.Dispose()   '释放源图片
+            PicMax.Dispose()   '释放源图片
             PicMax = Image.FromFile(HttpContext.Current.Server.MapPath(vUpPicPath & "/max/") & vTmpPicName)
         End If
 

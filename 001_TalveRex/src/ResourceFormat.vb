@@ -1,7 +1,6 @@
 Imports System
 Imports System.IO
 Imports System.Reflection
-Imports System.Resources
 
 Public Class ResourceFormat
 
@@ -12,8 +11,6 @@ Public Class ResourceFormat
     Function GetResource(ByVal resFullName As String, ByVal resItemName As String) As String
 
         Dim asmb As Assembly = System.Reflection.Assembly.GetCallingAssembly()
-
-        Dim rm As New ResourceManager(resFullName, asmb)
 
         Dim s As Stream = asmb.GetManifestResourceStream(resFullName & "." & resItemName)
 

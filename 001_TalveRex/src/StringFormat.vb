@@ -63,7 +63,6 @@ Public Class StringFormat
             l = Len(str)
             re = str
             t = 0
-            strlen = CLng(strlen)
             For i = 1 To l
                 c = Math.Abs(Asc(Mid(str, i, 1)))
                 If c > 255 Then
@@ -349,9 +348,8 @@ Public Class StringFormat
         Dim nowstring, cloakstring As StringBuilder
 
         nowstring = New StringBuilder()
-        nowstring.Remove(0, nowstring.Length)
 
-        Dim i, IntChar As Integer
+        Dim i As Integer
         For i = 0 To PersonalInfo.Length - 1
             nowstring.Append(Asc(PersonalInfo.Substring(i, 1)).ToString())
             If (i < PersonalInfo.Length - 1) Then
@@ -432,9 +430,6 @@ Public Class StringFormat
         imgurl = installDir & "images/"
         emotdir = installDir & "guestbook/images/emot/"
         strContent = FilterJS(strContent)
-        Dim i, j As Object
-        i = 0
-        j = 0
 
         '以下是非嵌套标签
         ' 处理图片[img][/img]

@@ -66,7 +66,7 @@ Public Class UserLook
     Public Sub SQLinster()
         Dim str
         Dim arr
-        Dim errParameter, errHandle, errAgent
+        Dim errHandle
         Dim i
         Dim strUrl
         errHandle = 3

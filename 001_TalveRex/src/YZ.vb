@@ -119,7 +119,7 @@ Public Class YZ
 
         Dim i As Integer = 17
         While (i >= 0)
-            iSum = (iSum + ((CDbl(Math.Pow(2, i)) Mod 11) * Integer.Parse(cid(17 - i).ToString(), System.Globalization.NumberStyles.HexNumber)))
+            iSum = (iSum + ((Math.Pow(2, i) Mod 11) * Integer.Parse(cid(17 - i).ToString(), System.Globalization.NumberStyles.HexNumber)))
             i = (i - 1)
         End While
         If ((iSum Mod 11) <> 1) Then
