@@ -35,8 +35,6 @@ Public Class ChartFormat
         ' the value row.
         If MaxHeight > 0 And MaxWidth > 0 And UBound(LabelArray) = UBound(NumArray) Then
 
-            Dim ChartLabels
-            ChartLabels = LabelArray
             Dim ChartValues
             ChartValues = NumArray
             Dim Maxnum
@@ -158,31 +156,31 @@ Public Class ChartFormat
             avgcolor(count, 1) = RAGB()
             avgcolor(count, 2) = RAGB()
         Next
-        Dim maxavg As Decimal
-        maxavg = 0
+        Dim maxValue As Decimal
+        maxValue = 0
         For count = 1 To UBound(total)
-            If maxavg < total(count, 1) Then
-                maxavg = total(count, 1)
+            If maxValue < total(count, 1) Then
+                maxValue = total(count, 1)
             End If
         Next
-        ' Int drops the fraction, so CStr gives only digits for Mid and Len to read. maxavg starts
+        ' Int drops the fraction, so CStr gives only digits for Mid and Len to read. maxValue starts
         ' at 0 and is never negative here.
-        maxavg = Int(maxavg)
-        Dim suibianyi, y1 As Decimal
+        maxValue = Int(maxValue)
+        Dim secondDigit, y1 As Decimal
         ' Rounds the largest value up to a tidy axis top. With two or more digits, the leading
         ' digit steps up by a half or a whole depending on whether the second digit is above 4;
         ' single digits go to 5 or 10. Examples: 37 gives 40, 32 gives 35, 347 gives 350, 7 gives
         ' 10, 3 gives 5. The result is never below the largest value, so bars stay inside the
         ' plot.
-        If maxavg > 9 Then
-            suibianyi = Mid(CStr(maxavg), 2, 1)
-            If suibianyi > 4 Then
-                y1 = (Int(maxavg / 10 ^ (Len(CStr(maxavg)) - 1)) + 1) * 10 ^ (Len(CStr(maxavg)) - 1)
+        If maxValue > 9 Then
+            secondDigit = Mid(CStr(maxValue), 2, 1)
+            If secondDigit > 4 Then
+                y1 = (Int(maxValue / 10 ^ (Len(CStr(maxValue)) - 1)) + 1) * 10 ^ (Len(CStr(maxValue)) - 1)
             Else
-                y1 = (Int(maxavg / 10 ^ (Len(CStr(maxavg)) - 1)) + 0.5) * 10 ^ (Len(CStr(maxavg)) - 1)
+                y1 = (Int(maxValue / 10 ^ (Len(CStr(maxValue)) - 1)) + 0.5) * 10 ^ (Len(CStr(maxValue)) - 1)
             End If
         Else
-            If maxavg > 4 Then y1 = 10 Else y1 = 5
+            If maxValue > 4 Then y1 = 10 Else y1 = 5
         End If
         Dim x As Decimal
         x = y1
@@ -293,27 +291,27 @@ Public Class ChartFormat
         colortype = "#69f"
         ' kuan is the left margin kept for axis labels in this chart.
         kuan = 70
-        Dim maxavg As Decimal
-        maxavg = 0
+        Dim maxValue As Decimal
+        maxValue = 0
         For count = 1 To UBound(total)
             For count2 = 1 To line_no
-                If maxavg < total(count, count2) Then
-                    maxavg = total(count, count2)
+                If maxValue < total(count, count2) Then
+                    maxValue = total(count, count2)
                 End If
             Next
         Next
-        maxavg = Int(maxavg)
-        Dim suibianyi, y1 As Decimal
+        maxValue = Int(maxValue)
+        Dim secondDigit, y1 As Decimal
         ' Same axis-top rounding as in ZZT.
-        If maxavg > 9 Then
-            suibianyi = Mid(CStr(maxavg), 2, 1)
-            If suibianyi > 4 Then
-                y1 = (Int(maxavg / 10 ^ (Len(CStr(maxavg)) - 1)) + 1) * 10 ^ (Len(CStr(maxavg)) - 1)
+        If maxValue > 9 Then
+            secondDigit = Mid(CStr(maxValue), 2, 1)
+            If secondDigit > 4 Then
+                y1 = (Int(maxValue / 10 ^ (Len(CStr(maxValue)) - 1)) + 1) * 10 ^ (Len(CStr(maxValue)) - 1)
             Else
-                y1 = (Int(maxavg / 10 ^ (Len(CStr(maxavg)) - 1)) + 0.5) * 10 ^ (Len(CStr(maxavg)) - 1)
+                y1 = (Int(maxValue / 10 ^ (Len(CStr(maxValue)) - 1)) + 0.5) * 10 ^ (Len(CStr(maxValue)) - 1)
             End If
         Else
-            If maxavg > 4 Then y1 = 10 Else y1 = 5
+            If maxValue > 4 Then y1 = 10 Else y1 = 5
         End If
         Dim x As Decimal
         x = y1
@@ -439,14 +437,14 @@ Public Class ChartFormat
             avgcolor(count, 1) = RAGB()
             avgcolor(count, 2) = RAGB()
         Next
-        Dim maxavg As Decimal
-        maxavg = 0
+        Dim valueSum As Decimal
+        valueSum = 0
         For count = 1 To UBound(total)
-            ' maxavg holds the sum of all values here. Every slice and percentage divides by it.
-            maxavg = maxavg + total(count, 1)
+            ' Every slice and percentage divides by this sum.
+            valueSum = valueSum + total(count, 1)
         Next
-        Dim suibianyi As Decimal
-        suibianyi = 0
+        Dim drawnShare As Decimal
+        drawnShare = 0
         For count = 1 To UBound(total)
             ' VML arc angles are in 1/65536 of a degree, so 23592960 is one full turn. The start
             ' angle is the running share of earlier slices and the sweep is this row's share.
@@ -458,10 +456,10 @@ Public Class ChartFormat
                              "width:" & all_width & "px;height:" & all_height & "px;z-index:1' " & _
                              "coordsize='1500,1400' " & _
                              "o:spt='100' adj='0,,0' " & _
-                             "path='m750,700ae750,700,750,700," & Int(23592960 * suibianyi) & "," & _
-                             Int(23592960 * total(count, 1) / maxavg) & "xe' fillcolor='" & avgcolor(count, 1) & "' strokecolor='#FFFFFF'><v:fill color2='" & avgcolor(count, 2) & "' rotate='t' focus='100%' type='gradient'/><v:stroke joinstyle='round'/><v:formulas/><v:path o:connecttype='segments'/></v:shape>" & vbCr)
+                             "path='m750,700ae750,700,750,700," & Int(23592960 * drawnShare) & "," & _
+                             Int(23592960 * total(count, 1) / valueSum) & "xe' fillcolor='" & avgcolor(count, 1) & "' strokecolor='#FFFFFF'><v:fill color2='" & avgcolor(count, 2) & "' rotate='t' focus='100%' type='gradient'/><v:stroke joinstyle='round'/><v:formulas/><v:path o:connecttype='segments'/></v:shape>" & vbCr)
             ' The running share keeps each slice starting where the previous one ended.
-            suibianyi = suibianyi + (total(count, 1) / maxavg)
+            drawnShare = drawnShare + (total(count, 1) / valueSum)
         Next
         If table_type = "A" Then
             strbuffer.Append("<v:rect id='_x0000_s1025' style='position:absolute;left:" & (table_x + all_width + 20) & "px;top:" & (table_y + 20) & "px;width:100px;height:" & UBound(total) * buttontop + 20 & "px;z-index:1'/>")
@@ -471,7 +469,7 @@ Public Class ChartFormat
                 strbuffer.Append("<v:rect id='_x0000_s1040' alt='' style='position:absolute;left:" & (table_x + all_width + 80) & "px;top:" & (table_y + 30 + (count - 1) * buttontop + 3) & "px;width:30px;height:20px;z-index:1' fillcolor='" & avgcolor(count, 1) & "'><v:fill color2='" & avgcolor(count, 2) & "' rotate='t' focus='100%' type='gradient'/></v:rect>")
                 strbuffer.Append("<v:shape id='_x0000_s1025' type='#_x0000_t202' alt='' style='position:absolute;left:" & (table_x + all_width + 110) & "px;top:" & (table_y + 30 + (count - 1) * buttontop) & "px;width:60px;height:" & buttontop & "px;z-index:1'>")
                 ' Two decimals with a leading digit. Example: 30 of 120 gives "25.00%".
-                strbuffer.Append("<v:textbox inset='0px,0px,0px,0px'><table cellspacing='3' cellpadding='0' width='100%' height='100%'><tr><td align='left'>" & FormatNumber(total(count, 1) * 100 / maxavg, 2, TriState.True) & "%</td></tr></table></v:textbox></v:shape>")
+                strbuffer.Append("<v:textbox inset='0px,0px,0px,0px'><table cellspacing='3' cellpadding='0' width='100%' height='100%'><tr><td align='left'>" & FormatNumber(total(count, 1) * 100 / valueSum, 2, TriState.True) & "%</td></tr></table></v:textbox></v:shape>")
             Next
         End If
         If table_type = "B" Then
@@ -480,7 +478,7 @@ Public Class ChartFormat
             For count = 1 To UBound(total)
                 ' The label angle is the middle of this slice: the earlier share plus half its
                 ' own.
-                angle = pi * 2 * (total(count, 1) / (maxavg * 2) + childtotal)
+                angle = pi * 2 * (total(count, 1) / (valueSum * 2) + childtotal)
                 ' The dot sits at 3/8 of the width and height from the centre, and the leader line
                 ' bends at 3/4.
                 x = table_x + all_width / 2 + Math.Cos(angle) * all_width * 3 / 8
@@ -501,8 +499,8 @@ Public Class ChartFormat
                 strbuffer.Append("<v:line id='_x0000_s1025' alt='' style='position:absolute;left:0;text-align:left;top:0;z-index:1' from='" & x & "px," & y & "px' to='" & x2 & "px," & y2 & "px' coordsize='21600,21600' strokecolor='#111111' strokeweight='1px'></v:line>")
                 strbuffer.Append("<v:line id='_x0000_s1025' alt='' style='position:absolute;left:0;text-align:left;top:0;z-index:1' from='" & x2 & "px," & y2 & "px' to='" & x3 & "px," & y2 & "px' coordsize='21600,21600' strokecolor='#111111' strokeweight='1px'></v:line>")
                 strbuffer.Append("<v:shape id='_x0000_s1025' type='#_x0000_t202' alt='' style='position:absolute;left:" & x4 & "px;top:" & (y2 - 10) & "px;width:100px;height:20px;z-index:1'>")
-                strbuffer.Append("<v:textbox inset='0px,0px,0px,0px'><table cellspacing='3' cellpadding='0' width='100%' height='100%'><tr><td align='left'><a title=" & total(count, 0) & total(count, 1) & ">" & total(count, 0) & "<a> " & FormatNumber(total(count, 1) * 100 / maxavg, 2, TriState.True) & "%</td></tr></table></v:textbox></v:shape>")
-                childtotal = childtotal + total(count, 1) / maxavg
+                strbuffer.Append("<v:textbox inset='0px,0px,0px,0px'><table cellspacing='3' cellpadding='0' width='100%' height='100%'><tr><td align='left'><a title=" & total(count, 0) & total(count, 1) & ">" & total(count, 0) & "<a> " & FormatNumber(total(count, 1) * 100 / valueSum, 2, TriState.True) & "%</td></tr></table></v:textbox></v:shape>")
+                childtotal = childtotal + total(count, 1) / valueSum
             Next
         End If
         strbuffer.Append("</body></html>")
@@ -538,8 +536,7 @@ Public Class ChartFormat
             Dim drawn(i - 1) As Integer
             Array.Copy(arrNum, drawn, i)
             arrNum(i) = getNum(drawn, tmpNum, minValue, maxValue, ranNum)
-            ' This only increments i. The Min result is discarded.
-            System.Math.Min(System.Threading.Interlocked.Increment(i), i - 1)
+            i = i + 1
         End While
         getRandomNum = arrNum
     End Function
@@ -556,7 +553,7 @@ Public Class ChartFormat
                 tmp = ra.Next(minValue, maxValue)
                 tmp = getNum(arrNum, tmp, minValue, maxValue, ra)
             End If
-            System.Math.Min(System.Threading.Interlocked.Increment(i), i - 1)
+            i = i + 1
         End While
         getNum = tmp
     End Function

@@ -159,7 +159,7 @@ Public Class ImageFormat
         Dim imgPoints As Drawing.Rectangle
         ' This identity matrix keeps the colours and multiplies only the alpha channel. For
         ' example, WatermarkAlpha 80 turns a fully opaque watermark pixel into 0.8 opacity.
-        Dim colorMatrixElements As Single()() = {New Single() {1, 0, 0, 0, 0}, New Single() {0, 1, 0, 0, 0}, New Single() {0, 0, 1, 0, 0}, New Single() {0, 0, 0, Convert.ToDouble(WatermarkAlpha) / 100, 0}, New Single() {0, 0, 0, 0, 1}}
+        Dim colorMatrixElements As Single()() = {New Single() {1, 0, 0, 0, 0}, New Single() {0, 1, 0, 0, 0}, New Single() {0, 0, 1, 0, 0}, New Single() {0, 0, 0, WatermarkAlpha / 100, 0}, New Single() {0, 0, 0, 0, 1}}
         Dim colorMatrix As Imaging.ColorMatrix = New Imaging.ColorMatrix(colorMatrixElements)
 
         ia.SetColorMatrix(colorMatrix, Imaging.ColorMatrixFlag.[Default], Imaging.ColorAdjustType.Bitmap)
@@ -167,7 +167,7 @@ Public Class ImageFormat
         Dim CallBack As Drawing.Graphics.DrawImageAbort
         ' Image.FromFile keeps the file locked until the image is disposed. The watermark is
         ' disposed as soon as it has been drawn.
-        Dim thumbImage As Drawing.Image = drawing.Image.FromFile(WatermarkPath)
+        Dim waterImage As Drawing.Image = Drawing.Image.FromFile(WatermarkPath)
         CallBack = New Drawing.Graphics.DrawImageAbort(AddressOf DrawImageCallback)
 
         ' Any non-zero value makes DrawImageCallback return False, so drawing is never aborted.
@@ -178,11 +178,11 @@ Public Class ImageFormat
         ' 60x50 destination, and watermark pixel 0,0 is drawn at 10,20. The area before the offset
         ' lies outside the source and is left untouched. A negative offset crops that many pixels
         ' from the left or top of the watermark instead.
-        imgPoints = New Drawing.Rectangle(0, 0, srcX + thumbImage.Width, srcY + thumbImage.Height)
+        imgPoints = New Drawing.Rectangle(0, 0, srcX + waterImage.Width, srcY + waterImage.Height)
 
-        newGraphics.DrawImage(thumbImage, imgPoints, 0 - srcX, 0 - srcY, srcX + thumbImage.Width, srcY + thumbImage.Height, GraphicsUnit.Pixel, ia, CallBack, imgPoint)
+        newGraphics.DrawImage(waterImage, imgPoints, 0 - srcX, 0 - srcY, srcX + waterImage.Width, srcY + waterImage.Height, GraphicsUnit.Pixel, ia, CallBack, imgPoint)
 
-        thumbImage.Dispose()
+        waterImage.Dispose()
 
         newGraphics.Dispose()
         Return newImage
@@ -232,13 +232,13 @@ Public Class ImageFormat
 
         Dim ia As New Imaging.ImageAttributes
         Dim imgPoints As Drawing.Rectangle
-        Dim colorMatrixElements As Single()() = {New Single() {1, 0, 0, 0, 0}, New Single() {0, 1, 0, 0, 0}, New Single() {0, 0, 1, 0, 0}, New Single() {0, 0, 0, Convert.ToDouble(WatermarkAlpha) / 100, 0}, New Single() {0, 0, 0, 0, 1}}
+        Dim colorMatrixElements As Single()() = {New Single() {1, 0, 0, 0, 0}, New Single() {0, 1, 0, 0, 0}, New Single() {0, 0, 1, 0, 0}, New Single() {0, 0, 0, WatermarkAlpha / 100, 0}, New Single() {0, 0, 0, 0, 1}}
         Dim colorMatrix As Imaging.ColorMatrix = New Imaging.ColorMatrix(colorMatrixElements)
 
         ia.SetColorMatrix(colorMatrix, Imaging.ColorMatrixFlag.[Default], Imaging.ColorAdjustType.Bitmap)
 
         Dim CallBack As Drawing.Graphics.DrawImageAbort
-        Dim thumbImage As Drawing.Image = drawing.Image.FromFile(WatermarkPath)
+        Dim waterImage As Drawing.Image = Drawing.Image.FromFile(WatermarkPath)
         CallBack = New Drawing.Graphics.DrawImageAbort(AddressOf DrawImageCallback)
 
         Dim imgPoint As New IntPtr(1)
@@ -249,49 +249,40 @@ Public Class ImageFormat
             Case ImageFormat.Place.LeftTop
                 srcX = 0
                 srcY = 0
-                Exit Select
             Case ImageFormat.Place.LeftMiddle
                 srcX = 0
                 ' The centring uses Double arithmetic rounded to even. For example, height 100
                 ' with a 31-pixel watermark gives 34.5, stored as 34. A watermark larger than the
                 ' canvas gives a negative offset, which crops it.
-                srcY = NewHeight / 2 - thumbImage.Height / 2
-                Exit Select
+                srcY = NewHeight / 2 - waterImage.Height / 2
             Case ImageFormat.Place.LeftBot
                 srcX = 0
-                srcY = NewHeight - thumbImage.Height
-                Exit Select
+                srcY = NewHeight - waterImage.Height
             Case ImageFormat.Place.CenterTop
-                srcX = NewWidth / 2 - thumbImage.Width / 2
+                srcX = NewWidth / 2 - waterImage.Width / 2
                 srcY = 0
-                Exit Select
             Case ImageFormat.Place.CenterMiddle
-                srcX = NewWidth / 2 - thumbImage.Width / 2
-                srcY = NewHeight / 2 - thumbImage.Height / 2
-                Exit Select
+                srcX = NewWidth / 2 - waterImage.Width / 2
+                srcY = NewHeight / 2 - waterImage.Height / 2
             Case ImageFormat.Place.CenterBot
-                srcX = NewWidth / 2 - thumbImage.Width / 2
-                srcY = NewHeight - thumbImage.Height
-                Exit Select
+                srcX = NewWidth / 2 - waterImage.Width / 2
+                srcY = NewHeight - waterImage.Height
             Case ImageFormat.Place.RightTop
-                srcX = NewWidth - thumbImage.Width
+                srcX = NewWidth - waterImage.Width
                 srcY = 0
-                Exit Select
             Case ImageFormat.Place.RightMiddle
-                srcX = NewWidth - thumbImage.Width
-                srcY = NewHeight / 2 - thumbImage.Height / 2
-                Exit Select
+                srcX = NewWidth - waterImage.Width
+                srcY = NewHeight / 2 - waterImage.Height / 2
             Case ImageFormat.Place.RightBot
-                srcX = NewWidth - thumbImage.Width
-                srcY = NewHeight - thumbImage.Height
-                Exit Select
+                srcX = NewWidth - waterImage.Width
+                srcY = NewHeight - waterImage.Height
         End Select
 
-        imgPoints = New Drawing.Rectangle(0, 0, srcX + thumbImage.Width, srcY + thumbImage.Height)
+        imgPoints = New Drawing.Rectangle(0, 0, srcX + waterImage.Width, srcY + waterImage.Height)
 
-        newGraphics.DrawImage(thumbImage, imgPoints, 0 - srcX, 0 - srcY, srcX + thumbImage.Width, srcY + thumbImage.Height, GraphicsUnit.Pixel, ia, CallBack, imgPoint)
+        newGraphics.DrawImage(waterImage, imgPoints, 0 - srcX, 0 - srcY, srcX + waterImage.Width, srcY + waterImage.Height, GraphicsUnit.Pixel, ia, CallBack, imgPoint)
 
-        thumbImage.Dispose()
+        waterImage.Dispose()
 
         newGraphics.Dispose()
         Return newImage
@@ -341,13 +332,13 @@ Public Class ImageFormat
 
         Dim ia As New Imaging.ImageAttributes
         Dim imgPoints As Drawing.Rectangle
-        Dim colorMatrixElements As Single()() = {New Single() {1, 0, 0, 0, 0}, New Single() {0, 1, 0, 0, 0}, New Single() {0, 0, 1, 0, 0}, New Single() {0, 0, 0, Convert.ToDouble(WatermarkAlpha) / 100, 0}, New Single() {0, 0, 0, 0, 1}}
+        Dim colorMatrixElements As Single()() = {New Single() {1, 0, 0, 0, 0}, New Single() {0, 1, 0, 0, 0}, New Single() {0, 0, 1, 0, 0}, New Single() {0, 0, 0, WatermarkAlpha / 100, 0}, New Single() {0, 0, 0, 0, 1}}
         Dim colorMatrix As Imaging.ColorMatrix = New Imaging.ColorMatrix(colorMatrixElements)
 
         ia.SetColorMatrix(colorMatrix, Imaging.ColorMatrixFlag.[Default], Imaging.ColorAdjustType.Bitmap)
 
         Dim CallBack As Drawing.Graphics.DrawImageAbort
-        Dim waterImage As Drawing.Image = drawing.Image.FromFile(WatermarkPath)
+        Dim waterImage As Drawing.Image = Drawing.Image.FromFile(WatermarkPath)
         CallBack = New Drawing.Graphics.DrawImageAbort(AddressOf DrawImageCallback)
 
         Dim imgPoint As New IntPtr(1)
@@ -390,13 +381,13 @@ Public Class ImageFormat
 
         Dim ia As New Imaging.ImageAttributes
         Dim imgPoints As Drawing.Rectangle
-        Dim colorMatrixElements As Single()() = {New Single() {1, 0, 0, 0, 0}, New Single() {0, 1, 0, 0, 0}, New Single() {0, 0, 1, 0, 0}, New Single() {0, 0, 0, Convert.ToDouble(WatermarkAlpha) / 100, 0}, New Single() {0, 0, 0, 0, 1}}
+        Dim colorMatrixElements As Single()() = {New Single() {1, 0, 0, 0, 0}, New Single() {0, 1, 0, 0, 0}, New Single() {0, 0, 1, 0, 0}, New Single() {0, 0, 0, WatermarkAlpha / 100, 0}, New Single() {0, 0, 0, 0, 1}}
         Dim colorMatrix As Imaging.ColorMatrix = New Imaging.ColorMatrix(colorMatrixElements)
 
         ia.SetColorMatrix(colorMatrix, Imaging.ColorMatrixFlag.[Default], Imaging.ColorAdjustType.Bitmap)
 
         Dim CallBack As Drawing.Graphics.DrawImageAbort
-        Dim waterImage As Drawing.Image = drawing.Image.FromFile(WatermarkPath)
+        Dim waterImage As Drawing.Image = Drawing.Image.FromFile(WatermarkPath)
         CallBack = New Drawing.Graphics.DrawImageAbort(AddressOf DrawImageCallback)
 
         Dim imgPoint As New IntPtr(1)
@@ -406,39 +397,30 @@ Public Class ImageFormat
             Case ImageFormat.Place.LeftTop
                 srcX = 0
                 srcY = 0
-                Exit Select
             Case ImageFormat.Place.LeftMiddle
                 srcX = 0
                 srcY = oldImage.Height / 2 - waterImage.Height / 2
-                Exit Select
             Case ImageFormat.Place.LeftBot
                 srcX = 0
                 srcY = oldImage.Height - waterImage.Height
-                Exit Select
             Case ImageFormat.Place.CenterTop
                 srcX = oldImage.Width / 2 - waterImage.Width / 2
                 srcY = 0
-                Exit Select
             Case ImageFormat.Place.CenterMiddle
                 srcX = oldImage.Width / 2 - waterImage.Width / 2
                 srcY = oldImage.Height / 2 - waterImage.Height / 2
-                Exit Select
             Case ImageFormat.Place.CenterBot
                 srcX = oldImage.Width / 2 - waterImage.Width / 2
                 srcY = oldImage.Height - waterImage.Height
-                Exit Select
             Case ImageFormat.Place.RightTop
                 srcX = oldImage.Width - waterImage.Width
                 srcY = 0
-                Exit Select
             Case ImageFormat.Place.RightMiddle
                 srcX = oldImage.Width - waterImage.Width
                 srcY = oldImage.Height / 2 - waterImage.Height / 2
-                Exit Select
             Case ImageFormat.Place.RightBot
                 srcX = oldImage.Width - waterImage.Width
                 srcY = oldImage.Height - waterImage.Height
-                Exit Select
         End Select
 
         imgPoints = New Drawing.Rectangle(0, 0, srcX + waterImage.Width, srcY + waterImage.Height)

@@ -74,12 +74,12 @@ Public Class MoneyFormat
     Function CChinese(ByVal StrEng As String) As String
         If ((Not IsNumeric(StrEng)) Or StrEng Like "*.*" Or StrEng Like "*-*") AndAlso Trim(StrEng) <> "" Then CChinese = "无效的数字" : Exit Function
         If Trim(StrEng) = "" Then CChinese = "" : Exit Function
-        Dim NumCh As String, IsChinese As String, Min As String
+        Dim NumCh As String, Units As String, BigUnits As String
         NumCh = "零壹贰叁肆伍陆柒捌玖"
-        IsChinese = " 拾佰仟 拾佰仟 拾佰仟 拾佰仟"
-        Min = " 万亿兆"
+        Units = " 拾佰仟 拾佰仟 拾佰仟 拾佰仟"
+        BigUnits = " 万亿兆"
         Dim Maxlen As Integer, Pl As Integer
-        Dim Ch As String, Noxten As String
+        Dim Ch As String, Result As String
         StrEng = CStr(CDec(StrEng))
         Maxlen = Len(StrEng)
         For Pl = 1 To Maxlen
@@ -89,17 +89,17 @@ Public Class MoneyFormat
                     Ch = ""
                 End If
             Else
-                Ch = Ch + Trim(Mid(IsChinese, Maxlen - Pl + 1, 1))
+                Ch = Ch + Trim(Mid(Units, Maxlen - Pl + 1, 1))
             End If
             If (Maxlen - Pl + 1) Mod 4 = 1 Then
-                Ch = Ch + Mid(Min, (Maxlen - Pl + 1) \ 4 + 1, 1)
+                Ch = Ch + Mid(BigUnits, (Maxlen - Pl + 1) \ 4 + 1, 1)
                 If Pl > 3 Then
                     If Mid(StrEng, Pl - 3, 4) = "0000" Then Ch = Left(Ch, Len(Ch) - 1)
                 End If
             End If
-            Noxten = Noxten + Trim(Ch)
+            Result = Result + Trim(Ch)
         Next Pl
-        CChinese = Noxten
+        CChinese = Result
     End Function
 
 End Class

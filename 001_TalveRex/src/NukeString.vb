@@ -7,21 +7,18 @@ Public Class NukeString
 
     Private Shared pyvalue() As Integer = {-20319, -20283, -19775, -19218, -18710, -18526, -18239, -17922, -17417, -16474, -16212, -15640, -15165, -14922, -14914, -14630, -14149, -14090, -13318, -12838, -12556, -11847, -11055}
 
-    Private str As String
-
     '/// <summary>
     '/// 根据类型格式化时间
     '/// </summary>
     '/// <param name="CDate">需要格式化的时间文本</param>
     '/// <param name="Type">格式化的类型 1:完整时分秒 2:只有年月日 3:中文完整时分秒 4:中文只有年月日 5:中文只有到分钟 6:带斜杠类型</param>
     Public Shared Function FormatDate(ByVal [CDate] As Object, ByVal Type As Integer) As String
-        Dim ret As String = ""
         Dim MyDate As DateTime = DateTime.Parse([CDate].ToString())
         Select Case Type
             Case 1
                 Return MyDate.ToString
             Case 2
-                Return MyDate.ToShortDateString.ToString
+                Return MyDate.ToShortDateString
             Case 3
                 Return MyDate.Year & "年" & MyDate.Month.ToString("00") & "月" & MyDate.Day.ToString("00") & "日 " & MyDate.Hour.ToString("00") & "点" & MyDate.Minute.ToString("00") & "分" & MyDate.Second.ToString("00") & "秒"
             Case 4
@@ -41,7 +38,7 @@ Public Class NukeString
     ''' <returns>拼音</returns>
     Public Shared Function GB2Spell(ByVal str As String) As String
 
-        Dim asc As Byte() = New Byte(2) {}
+        Dim asc As Byte()
 
         Dim i As Integer = 0
 
@@ -254,8 +251,8 @@ Public Class NukeString
     End Function
 
     Public Shared Function IsGUID(ByVal obj) As Boolean
-        Dim email As New Regex("^([a-fA-F0-9]{8})(-)([a-fA-F0-9]{4})\2([a-fA-F0-9]{4}\2([a-fA-F0-9]{4})\2([a-fA-F0-9]{12}))$")
-        Dim regm As Match = email.Match(obj.ToString)
+        Dim guidPattern As New Regex("^([a-fA-F0-9]{8})(-)([a-fA-F0-9]{4})\2([a-fA-F0-9]{4}\2([a-fA-F0-9]{4})\2([a-fA-F0-9]{12}))$")
+        Dim regm As Match = guidPattern.Match(obj.ToString)
         Dim blnResult As Boolean = regm.Success
         Return blnResult
     End Function

@@ -101,7 +101,6 @@ Public Class Security
         For Each b In ms.ToArray
             ret.AppendFormat("{0:X2}", b)
         Next
-        ret.ToString()
 
         Return ret.ToString()
 
@@ -132,7 +131,6 @@ Public Class Security
         Dim cs As New CryptoStream(ms, des.CreateDecryptor, CryptoStreamMode.Write)
         cs.Write(inputByteArray, 0, inputByteArray.Length)
         cs.FlushFinalBlock()
-        Dim ret As New StringBuilder
         Return System.Text.Encoding.Default.GetString(ms.ToArray)
 
     End Function
@@ -157,16 +155,16 @@ Public Class Security
         Dim DES As New DESCryptoServiceProvider
         Dim Buff() As Byte
 
-        Dim Crtpto As ICryptoTransform
+        Dim Transform As ICryptoTransform
         Dim CryptStream As CryptoStream
 
         DES.Key = ASCIIEncoding.ASCII.GetBytes(sKey)
         DES.IV = ASCIIEncoding.ASCII.GetBytes(sKey)
 
-        Crtpto = DES.CreateEncryptor(DES.Key, DES.IV)
+        Transform = DES.CreateEncryptor(DES.Key, DES.IV)
         Buff = Encoding.UTF8.GetBytes(Value)
         Dim Stream As New IO.MemoryStream
-        CryptStream = New CryptoStream(Stream, Crtpto, CryptoStreamMode.Write)
+        CryptStream = New CryptoStream(Stream, Transform, CryptoStreamMode.Write)
         CryptStream.Write(Buff, 0, Buff.Length)
         CryptStream.FlushFinalBlock()
         CryptStream.Close()
@@ -178,16 +176,16 @@ Public Class Security
 
         Dim Buff() As Byte
 
-        Dim Crtpto As ICryptoTransform
+        Dim Transform As ICryptoTransform
         Dim CryptStream As CryptoStream
 
         DES.Key = ASCIIEncoding.ASCII.GetBytes(sKey)
         DES.IV = ASCIIEncoding.ASCII.GetBytes(sKey)
 
-        Crtpto = DES.CreateDecryptor(DES.Key, DES.IV)
+        Transform = DES.CreateDecryptor(DES.Key, DES.IV)
         Buff = Convert.FromBase64String(Value)
         Dim Stream As New IO.MemoryStream
-        CryptStream = New CryptoStream(Stream, Crtpto, CryptoStreamMode.Write)
+        CryptStream = New CryptoStream(Stream, Transform, CryptoStreamMode.Write)
         CryptStream.Write(Buff, 0, Buff.Length)
         CryptStream.FlushFinalBlock()
         CryptStream.Close()

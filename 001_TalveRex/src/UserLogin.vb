@@ -138,13 +138,13 @@ Public Class UserLogin
             For intK = 0 To UBound(Temp)
                 If Temp(2) = HttpContext.Current.Request.Cookies("code").Value Then
                     HttpContext.Current.Application("online") = Replace(HttpContext.Current.Application("online"), OnlineList(intJ) & ",", "")
-                    GoTo haLed
+                    GoTo ExpireCookie
                 End If
             Next
 
             intJ += 1
         End While
-haLed:
+ExpireCookie:
         HttpContext.Current.Response.Cookies("userInfo").Expires = DateTime.Now.AddDays(-1)
     End Function
     Public Function OnlineUser(ByVal UserList) As String
