@@ -12,7 +12,6 @@ namespace DBHelper
 		private string		name;
 		private SqlCommand command;
 		private bool create = true;
-		private bool createstrong = false;
 
 		public StoredProc(string name)
 		{

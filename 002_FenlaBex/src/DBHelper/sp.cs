@@ -58,7 +58,7 @@ namespace DBHelper {
 		private void GetSPs()
 		{
 			allsp.Clear();
-			getSP.CommandText = string.Format("SELECT ROUTINE_NAME FROM INFORMATION_SCHEMA.ROUTINES WHERE (ROUTINE_TYPE = 'PROCEDURE') ORDER BY ROUTINE_NAME");
+			getSP.CommandText = "SELECT ROUTINE_NAME FROM INFORMATION_SCHEMA.ROUTINES WHERE (ROUTINE_TYPE = 'PROCEDURE') ORDER BY ROUTINE_NAME";
 			conn.Open();
 			// CommandBehavior.CloseConnection makes reader.Close also close conn. GetParameters
 			// relies on that because it calls Open again, and opening a connection that is already

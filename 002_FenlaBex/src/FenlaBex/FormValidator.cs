@@ -45,7 +45,7 @@ namespace FenlaBex
             // defaults instead of receiving "".
             if (PropertiesValue != "")
             {
-                WebControl.Attributes["" + Properties + ""] = PropertiesValue.ToString();
+                WebControl.Attributes[Properties] = PropertiesValue;
             }
         }
         #endregion

@@ -11,8 +11,6 @@ namespace FenlaBex
 	/// </summary>
 	public class NukeString
 	{
-		private string str;
-
 		/// <summary>
 		/// 格式化日期
 		/// </summary>
@@ -36,7 +34,7 @@ namespace FenlaBex
 				case 1:
 					return d.ToString();
 				case 2:
-					return d.ToShortDateString().ToString();
+					return d.ToShortDateString();
 				case 3:
 					return d.Year+"年"+d.Month.ToString("00")+"月"+d.Day.ToString("00")+"日 "+d.Hour.ToString("00")+"点"+d.Minute.ToString("00")+"分"+d.Second.ToString("00")+"秒";
                 case 4:
@@ -66,7 +64,7 @@ namespace FenlaBex
 		/// <returns>简拼字符串</returns>
 		public static string GB2Spell(string str)
 		{
-			byte[] cstring = new byte[2]; 
+			byte[] cstring; 
 			string Chars="";			
 			int Value = 0; 			
 			int Code1 = 0; 
@@ -76,8 +74,8 @@ namespace FenlaBex
 			for (int i = 0; i < strArray.Length; i++) 
 			{ 
 				cstring = System.Text.Encoding.Default.GetBytes(strArray[i].ToString()); 
-				Code1 = (short)(cstring[0]); 
-				Code2 = cstring.Length > 1 ? (short)(cstring[1]) : 0; 
+				Code1 = cstring[0]; 
+				Code2 = cstring.Length > 1 ? cstring[1] : 0; 
 				// Values 1 to 159 are kept as the character itself; a character of one byte is its own value.
 				Value = cstring.Length > 1 ? Code1 * 256 + Code2 - 65536 : Code1; if (Value > 0 && Value < 160) 
 				{ 
@@ -136,14 +134,14 @@ namespace FenlaBex
 					result+=guid.ToString()[i];
 				}
 			}
-			int Int=int.Parse(result.Replace("-","").Substring(0,Length));
-			if(Int.ToString().Length!=Length)
+			int number=int.Parse(result.Replace("-","").Substring(0,Length));
+			if(number.ToString().Length!=Length)
 			{
 				// A leading zero makes the number shorter than Length, so draw again until it has
 				// exactly Length digits. Length must be 1 to 9 so the result fits in an int.
-				Int=GetRandomNext(Length);
+				number=GetRandomNext(Length);
 			}
-			return Int;
+			return number;
 		}
 
         /// <summary>

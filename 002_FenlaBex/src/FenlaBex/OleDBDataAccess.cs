@@ -18,7 +18,6 @@ namespace FenlaBex
 		private OleDbCommand deleteCommand;
 		private int intAutoID = 0;
 		private DBConfigration myDBConfigration = new DBConfigration();
-		private WriteLog myWriteLog = new WriteLog();
 		private WriteLog WriteLog = new WriteLog();
 		private CommonFuction CommonFuction = new CommonFuction();
 

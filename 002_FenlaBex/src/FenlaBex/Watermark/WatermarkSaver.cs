@@ -56,7 +56,7 @@ namespace FenlaBex.Watermark
 			get{return _watermarker;}
 		}
 
-		public WatermarkSaver(string[] files,Watermarker watermarker):base()
+		public WatermarkSaver(string[] files,Watermarker watermarker)
 		{
 			_files = files;
 			_watermarker = watermarker;

@@ -46,7 +46,7 @@ namespace FenlaBex.Watermark
 
 		private Graphics _graphics=null;
 		
-		private Watermarker():base()
+		private Watermarker()
 		{}
 
 		/// <summary>
@@ -205,8 +205,8 @@ namespace FenlaBex.Watermark
 		/// <returns></returns>
 		public Image MarkIt(Image sourceImage)
 		{
-			// The source image is used only to size and seed the 32bpp ARGB canvas. After line 192
-			// every drawing step works on copies, never on the caller's image.
+			// The source image is used only to size and seed the 32bpp ARGB canvas. Once the canvas
+			// is drawn, every drawing step works on copies, never on the caller's image.
 			_sourceImage = sourceImage;
 			int w=_sourceImage.Width;
 			int h=_sourceImage.Height;
